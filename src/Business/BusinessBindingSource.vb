@@ -1,0 +1,46 @@
+Namespace Business
+
+	''' <summary>
+	''' This class must be inherited for each defined BusinessLayer (BO) class. The inherited class
+	''' will only declare a SourceBO property of the same type as the BusinessLayer class. This
+	''' allows the designer to limit the choice of BusinessLayer class for this BusinessBindingSource
+	''' component.
+	''' </summary>
+	''' <typeparam name="TSourceBO">BusinessLayer class.</typeparam>
+	<System.ComponentModel.ToolboxItem(False)> _
+	Public MustInherit Class BusinessBindingSource(Of TSourceBO As {New, BusinessLayer}) : Inherits BusinessBindingSource
+
+#Region " Public Properties "
+
+		''' <summary>
+		''' Gets the strongly typed BusinessLayer instance.
+		''' </summary>
+		''' <value>The backing BusinessLayer instance.</value>
+		Public ReadOnly Property SourceBO() As TSourceBO
+			Get
+				' This is the same instance assigned to BusinessObject in the constructor, typed
+				' as TSourceBO.
+				Return _SourceBO
+			End Get
+		End Property
+		Private _SourceBO As New TSourceBO()
+
+#End Region ' End Public Properties
+
+#Region " Constructors "
+
+		''' <summary>
+		''' Creates a new instance.
+		''' </summary>
+		Public Sub New()
+			MyBase.New()
+			' VB runs field initializers after MyBase.New. The base constructor therefore sees no
+			' business object, and it is handed over only here.
+			Me.BusinessObject = _SourceBO
+		End Sub
+
+#End Region ' End Constructors
+
+	End Class
+
+End Namespace
