@@ -155,7 +155,7 @@ Namespace Business
         ''' Clears all broken rules for a specific row.
         ''' </summary>
         ''' <param name="RowIndex">Row index (in the DataTable.Rows collection).</param>
-        Public Sub Clear(ByVal RowIndex As Integer)
+        Public Overloads Sub Clear(ByVal RowIndex As Integer)
             ' Matches are gathered first because removing entries while enumerating
             ' Dictionary.Values would invalidate the enumerator.
             Dim BrokenRules As New List(Of BrokenRule)()

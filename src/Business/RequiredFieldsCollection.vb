@@ -11,7 +11,7 @@ Namespace Business
     '''   Adds a property to the collection.
     ''' </summary>
     ''' <param name="Item"> The property to add to the collection.</param>
-    Public Overloads Sub Add(ByVal Item As IRequiredField)
+    Public Overloads Sub Add(ByVal Item As IRequiredField) Implements IRequiredFieldsCollection.Add
       ' Writing to InnerList skips the CollectionBase OnInsert and OnValidate hooks, so the
       ' OnInsert override below is never reached from Add, AddRange or the Item setter. Duplicates
       ' and Nothing are accepted.
