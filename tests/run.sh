@@ -6,6 +6,7 @@ cd "$(dirname "$0")/.."
 need=()
 command -v mono >/dev/null || need+=(mono-complete)
 command -v Xvfb >/dev/null || need+=(xvfb)
+[ -x /usr/sbin/mariadbd ] || need+=(mariadb-server)
 if [ ${#need[@]} -gt 0 ]; then
     apt-get update -qq && DEBIAN_FRONTEND=noninteractive apt-get install -y -qq "${need[@]}" >/dev/null || exit 1
 fi
@@ -16,6 +17,9 @@ if [ -z "${DISPLAY:-}" ]; then
     pgrep -f "Xvfb :99" >/dev/null || { Xvfb :99 -screen 0 1280x1024x24 >/dev/null 2>&1 & sleep 1; }
 fi
 export MONO_IOMAP=all
+
+# The data tests reach SQL Server's stand-in (see the README).
+bash stubs/start-sqlserver-standin.sh || exit 1
 
 out=$(mktemp)
 dotnet test tests/VelmeNexStrataFrame.Tests.vbproj -nologo 2>&1 | tee "$out"

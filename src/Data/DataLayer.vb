@@ -1446,8 +1446,8 @@ Public Class DataLayer : Implements IDisposable
     End Sub
 
     ''' <summary>
-    ''' Transactional saves never accept row changes, so after commit the caller's tables still show
-    ''' their rows as pending.
+    ''' Transactional saves do not accept row changes themselves; the commit accepts the rows of the
+    ''' tables saved in the transaction.
     ''' </summary>
     Public Shared Sub TransactionCommit(ByVal DataSourceKey As String, ByVal TransactionKey As String)
         'commit the transaction
