@@ -1,6 +1,19 @@
 Namespace Business
 
 	''' <summary>
+	''' The component that exposes a business object to Windows Forms binding; the generic
+	''' BusinessBindingSource(Of TSourceBO) derives from it for each business object class.
+	''' </summary>
+	Public MustInherit Class BusinessBindingSource : Inherits System.ComponentModel.Component
+
+		''' <summary>
+		''' Gets or sets the business object this source exposes.
+		''' </summary>
+		Public Property BusinessObject() As BusinessLayer
+
+	End Class
+
+	''' <summary>
 	''' This class must be inherited for each defined BusinessLayer (BO) class. The inherited class
 	''' will only declare a SourceBO property of the same type as the BusinessLayer class. This
 	''' allows the designer to limit the choice of BusinessLayer class for this BusinessBindingSource

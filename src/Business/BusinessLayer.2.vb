@@ -26,9 +26,9 @@ Namespace Business
         Implements System.ComponentModel.IDataErrorInfo
 
 #Region " Events "
-        Protected Overridable Sub OnServerDataChanged(ByVal e As SqlNotificationEventArgs)
+        Protected Overridable Sub OnServerDataChanged(ByVal e As SqlNotificationEventArgs) Handles _InternalDataLayer.ServerDataChanged
             ' Raised the ServerDataChanged Event
-            RaiseEvent ServerDataChanged(e)
+            RaiseEvent ServerDataChanged(New ServerDataChangedEventArgs(e))
 
         End Sub
 
@@ -92,6 +92,35 @@ Namespace Business
         Private WithEvents _InternalDataLayer As DataLayer
         Private WithEvents _ParentForm As BaseForm
 
+        ' Backing fields of the properties in this piece and of the private infrastructure.
+        Private __SyncObject As ISynchronizeInvoke
+        Private _CurrentRowIndexInternal As Integer
+        Private _DoNotSynchronizeEvents As Boolean
+        Private _SharedDataTableKeyExternal As String
+        Private _SharedDataTableKeyInternal As String
+        Private _SharedDataTableShareRowIndex As Boolean
+        Private _AuditDataChanges As Boolean
+        Private _NeverAuditDataChanges As Boolean
+        Private _FieldsToExcludeFromInsert As String()
+        Private _FieldsToExcludeFromUpdate As String()
+        Private _CheckSecurityOnFields As CheckFieldSecurityType
+        Private _CollisionNotificationType As CollisionNotificationOptions
+        Private _IncludeInFormAdd As Boolean
+        Private _IncludeInFormDelete As Boolean
+        Private _IncludeInFormEdit As Boolean
+        Private _IncludeInFormNavigate As Boolean
+        Private _IncludeInFormSave As Boolean
+        Private _IncludeInFormUndo As Boolean
+        Private _PrimaryKeyIsUpdatable As Boolean
+        Private _RowVersionOrTimestampColumn As String
+        Private _SetDirtyOnEdit As Boolean
+        Private _CurrentIsDirty As Boolean
+        Private _SavedCurrentRowIndex As Integer
+        ''' <summary>
+        ''' The business objects saved in each open transaction, by "DataSourceKey|TransactionKey".
+        ''' </summary>
+        Private Shared _BosOnTransaction As New Dictionary(Of String, List(Of BusinessLayer))
+
         Private Property _SyncObject() As ISynchronizeInvoke
             Get
                 ' With DoNotSynchronizeEvents set, no sync object is reported, so events such as
@@ -112,6 +141,67 @@ Namespace Business
 
             End Set
         End Property
+#End Region
+
+#Region " Constructor "
+
+        ''' <summary>
+        ''' Creates a business object with no rows and the default settings; it touches no database,
+        ''' so the designer and BusinessBindingSource can create one.
+        ''' </summary>
+        Public Sub New()
+            'The collections and locks the business object works with
+            _ChildBusinessObjects = New List(Of BusinessLayer)
+            _BoundControls = New List(Of IBusinessBindable)
+            _BindingEditableFieldsToIgnore = New List(Of String)
+            _BrokenRules = New BrokenRulesCollection
+            _DependendUponBOs = New BusinessObjectCollection
+            _PropertyChangedHandlers = New Dictionary(Of String, EventHandler)
+            _ChangedPropertiesDuringSave = New Dictionary(Of String, EventHandler)
+            _PrimaryKeyPostPreSaveValues = New PrePostPkValuesDictionary
+            _RegisteredForeignKeys = New List(Of ForeignKeyInfo)
+            _IgnoreDisposeLock = New Object
+            _RequiredFields = New RequiredFieldsCollection
+            _FieldsToExcludeFromInsert = New String() {}
+            _FieldsToExcludeFromUpdate = New String() {}
+
+            'No current row, no saved row, no shared table
+            _CurrentRowIndexInternal = -1
+            _SavedCurrentRowIndex = -1
+            _SharedDataTableKeyExternal = String.Empty
+            _SharedDataTableKeyInternal = String.Empty
+
+            'The values the DefaultValue attributes state
+            _DataSourceKey = ""
+            _SavedSort = ""
+            _AddSecurityKey = ""
+            _EditSecurityKey = ""
+            _DeleteSecurityKey = ""
+            _QuerySecurityKey = ""
+            _InsertStoredProcedureName = ""
+            _UpdateStoredProcedureName = ""
+            _DeleteStoredProcedureName = ""
+            _OracleSequenceName = ""
+            _RowVersionOrTimestampColumn = ""
+            _StoredProcedureParameterPrefix = "@"
+            _DataAccessLayerThreads = 1
+            _AcceptRowChangesMode = AcceptRowChangesOptions.AcceptAfterRowSaved
+            _ErrorSavingMode = ErrorSavingOptions.FailOnError
+            _ChildAutoFilterOption = AutoChildFilterOptions.Off
+            _AutoNavigateToFirstBrokenRow = True
+            _ManageUIReadOnlyState = True
+            _ManageSecurityReadOnlyState = True
+            _CheckCurrentRowBeforeNavigate = True
+            _GetServerValuesOnConcurrencyException = True
+            _PrimaryKeyIsAutoIncremented = True
+            _UpdateConcurrencyType = ConcurrencyTypeOptions.OptimisticAllFields
+            _DeleteConcurrencyType = ConcurrencyTypeOptions.None
+            _CheckSecurityOnFields = CheckFieldSecurityType.WhenPermissionKeySet
+            _CollisionNotificationType = CollisionNotificationOptions.RaiseEvent
+            _IncludeInFormSave = True
+            _SetDirtyOnEdit = True
+        End Sub
+
 #End Region
 
 #Region " CurrentRowIndex - Private "

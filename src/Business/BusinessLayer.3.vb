@@ -9,13 +9,7 @@ Partial Public Class BusinessLayer
 #Region " Private Members "
 
 #Region " Backing Fields "
-    Private Property _ParentForm As VelmeNex.StrataFrame.UI.Windows.Forms.BaseForm
-    Private Property _SyncObject As ISynchronizeInvoke
-    Private Property _CurrentRowIndex As Integer
-    Private Property _CurrentDataTable As DataTable
     Private _Loaded As Boolean
-
-    Private Property _DataLayer As VelmeNex.StrataFrame.Data.DataLayer
 
     Private _AddSecurityKey As String
     Private _AllowNullValuesOnNewRow As Boolean
@@ -69,7 +63,7 @@ Partial Public Class BusinessLayer
 #Region " InitializationPriority "
     'this property is used to ensure that the business objects are constructed in an order set by the designer.
     Private _InitializationPriority As Integer
-    Public Property InitializationPriority As Integer
+    Public Property InitializationPriority As Integer Implements UI.IInitOnFormLoad.InitializationPriority
         Get
             Return _InitializationPriority
         End Get

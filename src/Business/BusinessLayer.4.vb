@@ -35,7 +35,7 @@ Namespace Business
         ''' Shared by every BusinessLayer instance, so cleanup must remove this object's references
         ''' from it.
         ''' </summary>
-        Private Shared _SharedTables As SharedDataTableCollection
+        Private Shared _SharedTables As New SharedDataTableCollection
 
         '''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''
         '   Notifications
@@ -109,7 +109,7 @@ Namespace Business
             End Try
 
             'Put the new DataTable in place and setup the handler
-            Me(IsSharedTable) = NewTable
+            Me._CurrentDataTable(IsSharedTable) = NewTable
             AddHandler Me._CurrentDataTable.DefaultView.ListChanged, AddressOf Me.CurrentView_ListChanged
 
             ' Accepting changes marks freshly loaded rows Unchanged, so they are not saved as
@@ -238,6 +238,21 @@ Namespace Business
             Next
 
             Return isValid
+        End Function
+
+        ''' <summary>
+        ''' Raises CheckSecurity for the permission key and returns whether the current user is
+        ''' allowed; if not, SecurityDenied is raised.
+        ''' </summary>
+        Private Function CheckSecurityKey(ByVal PermissionKey As String) As Boolean
+            Dim securityArgs As New CheckSecurityEventArgs(PermissionKey)
+            Me.OnCheckSecurity(securityArgs)
+
+            If securityArgs.PermissionInfo.Action = PermissionAction.Allow Then
+                Return True
+            End If
+            Me.OnSecurityDenied(New SecurityDeniedEventArgs(PermissionKey, securityArgs.PermissionInfo))
+            Return False
         End Function
 
         Private Sub ClearWebControl(ByVal ControlToBind As IWebBusinessBindable, ByVal Binding As IWebBinding)
@@ -491,6 +506,24 @@ Namespace Business
             'Return the reval
             Return reval
         End Function
+
+        ''' <summary>
+        ''' Releases the business object through CleanUp, unless IncrementIgnoreDispose asked for
+        ''' this call to be ignored.
+        ''' </summary>
+        Protected Overrides Sub Dispose(ByVal disposing As Boolean)
+            SyncLock Me._IgnoreDisposeLock
+                If Me._IgnoreDisposeIterations > 0 Then
+                    Me._IgnoreDisposeIterations -= 1
+                    Return
+                End If
+            End SyncLock
+
+            If disposing Then
+                Me.CleanUp()
+            End If
+            MyBase.Dispose(disposing)
+        End Sub
 
         Private Function FillOrGetByParent(ByVal Parent As BusinessLayer, ByVal ReplaceCurrentTable As Boolean) As DataTable
             Dim pkList As New List(Of Object)()
@@ -834,6 +867,34 @@ Namespace Business
         End Function
 
         ''' <summary>
+        ''' Returns the primary key of the current row.
+        ''' </summary>
+        Public Function GetPrimaryKeyValue() As PrimaryKeyValue
+            Return Me.GetPrimaryKeyValue(Me.CurrentRow)
+        End Function
+
+        ''' <summary>
+        ''' Returns the primary key of the row; a deleted row gives the key it had.
+        ''' </summary>
+        Public Function GetPrimaryKeyValue(ByVal Row As DataRow) As PrimaryKeyValue
+            Dim keyFields As String() = Me.PrimaryKeyFields
+            Dim values(keyFields.Length - 1) As Object
+            Dim version As DataRowVersion = If(Row.RowState = DataRowState.Deleted, DataRowVersion.Original, DataRowVersion.Default)
+
+            For index As Integer = 0 To keyFields.Length - 1
+                values(index) = Row(keyFields(index), version)
+            Next
+            Return New PrimaryKeyValue(values)
+        End Function
+
+        ''' <summary>
+        ''' Returns the descriptor of a field; it is the sender of the field's value-changed handlers.
+        ''' </summary>
+        Private Function GetPropertyDescriptor(ByVal FieldName As String) As PropertyDescriptor
+            Return Me.GetDescriptor(FieldName)
+        End Function
+
+        ''' <summary>
         ''' Returns the delegates whose target is not SourceBO. A Nothing delegate gives an empty
         ''' array.
         ''' </summary>
@@ -868,6 +929,19 @@ Namespace Business
                 Me.PropertyDescriptors.AddRange(Me.GetCustomBindablePropertyDescriptors)
             End If
         End Sub
+
+        ''' <summary>
+        ''' Returns whether the field is one of the primary key fields, ignoring case as the
+        ''' columns do.
+        ''' </summary>
+        Friend Function IsPrimaryKeyField(ByVal FieldName As String) As Boolean
+            For Each keyField As String In Me.PrimaryKeyFields
+                If keyField.Equals(FieldName, StringComparison.OrdinalIgnoreCase) Then
+                    Return True
+                End If
+            Next
+            Return False
+        End Function
 
 #End Region '[Methods]
 #End Region '[Private]

@@ -743,6 +743,21 @@ Namespace Business
 
         End Sub
 
+        ''' <summary>
+        ''' Navigates back to the row SaveCurrentRowIndex saved (or stays on the current row when
+        ''' none is saved), on the last row if fewer rows remain, so the bound controls show it.
+        ''' ClearSavedIndex forgets the saved row afterwards.
+        ''' </summary>
+        Private Sub RestoreCurrentRowIndex(ByVal ClearSavedIndex As Boolean)
+            Dim rowIndex As Integer = If(_SavedCurrentRowIndex > -1, _SavedCurrentRowIndex, _CurrentRowIndex)
+
+            Navigate(BusinessNavigationDirection.AbsolutePosition, Math.Min(rowIndex, Count - 1), Nothing)
+
+            If ClearSavedIndex Then
+                _SavedCurrentRowIndex = -1
+            End If
+        End Sub
+
         Private Sub SaveCurrentRowIndex(ByVal OverwritePreviousSave As Boolean)
             'This functionality utilizes the private variables
             'directly to prevent pre value storing in history

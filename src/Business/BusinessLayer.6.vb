@@ -25,8 +25,6 @@ Partial Public Class BusinessLayer
 
 #Region "Private Member Variables"
     'Core
-    Private _SyncObject As ISynchronizeInvoke
-    Private _CurrentRowIndex As Integer
 
     'Object References
 
@@ -507,6 +505,30 @@ Partial Public Class BusinessLayer
 
 #Region "Methods"
     'Form-Level Methods
+    ''' <summary>
+    ''' Adds a handler that runs when the field's value changes (a bound control listening).
+    ''' </summary>
+    Friend Sub AddPropertyChangedHandler(ByVal PropertyName As String, ByVal Handler As EventHandler)
+        Dim propertyChangedHandler As EventHandler = Nothing
+        _PropertyChangedHandlers.TryGetValue(PropertyName, propertyChangedHandler)
+        _PropertyChangedHandlers(PropertyName) = DirectCast([Delegate].Combine(propertyChangedHandler, Handler), EventHandler)
+    End Sub
+
+    ''' <summary>
+    ''' Removes a handler added by AddPropertyChangedHandler.
+    ''' </summary>
+    Friend Sub RemovePropertyChangedHandler(ByVal PropertyName As String, ByVal Handler As EventHandler)
+        Dim propertyChangedHandler As EventHandler = Nothing
+        If _PropertyChangedHandlers.TryGetValue(PropertyName, propertyChangedHandler) Then
+            propertyChangedHandler = DirectCast([Delegate].Remove(propertyChangedHandler, Handler), EventHandler)
+            If propertyChangedHandler Is Nothing Then
+                _PropertyChangedHandlers.Remove(PropertyName)
+            Else
+                _PropertyChangedHandlers(PropertyName) = propertyChangedHandler
+            End If
+        End If
+    End Sub
+
     Public Sub InvokeCustomPropertyChangedHandler(ByVal propertyName As String)
         Dim propertyChangedHandler As EventHandler
         ' A property with no registered handler is ignored.
@@ -816,6 +838,36 @@ Partial Public Class BusinessLayer
 
         ' Or does not short-circuit, so ShowBrokenRules runs even when no rule is broken. The
         ' result is True when there are no broken rules or when ShowBrokenRules returns True.
+        Return isValid
+    End Function
+
+    ''' <summary>
+    ''' Checks the rules of the current row only, the way CheckRules checks each row. Returns True
+    ''' when the row has no broken rule or a BusinessRulesChecked handler lets it pass.
+    ''' </summary>
+    Public Function CheckRulesOnRow(ByVal RaiseCheckedEvent As Boolean) As Boolean
+        Dim rowIndex As Integer = _CurrentRowIndex
+
+        If rowIndex = -1 Then
+            Return True
+        End If
+        _IsCheckingRules = True
+
+        _BrokenRules.Clear(rowIndex)
+        CurrentRow.ClearErrors()
+        If CurrentRow.RowState <> DataRowState.Unchanged AndAlso CurrentRow.RowState <> DataRowState.Deleted Then
+            CheckRequiredFields()
+            OnCheckRulesOnCurrentRow(New CheckRulesEventArgs)
+            For Each rule As BrokenRule In _BrokenRules.ItemsByRowIndex(rowIndex)
+                If _CurrentDataTable.Columns.Contains(rule.FieldName) Then
+                    CurrentRow.SetColumnError(rule.FieldName, rule.Description)
+                End If
+            Next
+        End If
+
+        Dim isValid As Boolean = (_BrokenRules.CountByRowIndex(rowIndex) = 0) Or ShowBrokenRules(RaiseCheckedEvent)
+
+        _IsCheckingRules = False
         Return isValid
     End Function
 

@@ -37,10 +37,6 @@ Namespace Business
         ''' </summary>
         Private _RegisteredForeignKeys As List(Of ForeignKeyInfo)
 
-        Private WithEvents _CurrentDataTable As DataTable
-
-        Private WithEvents _DataLayer As DataLayer
-
 #End Region
 
 #Region " Methods "
@@ -142,8 +138,8 @@ Namespace Business
 #Region " _ReCreateDataLayer "
 
         Public Sub ReCreateDataLayer()
-            ' _DataLayer is declared WithEvents, so assigning a new instance moves its event
-            ' handlers from the old data layer to the new one.
+            ' _DataLayer stores into the WithEvents _InternalDataLayer, so assigning a new instance
+            ' moves its event handlers from the old data layer to the new one.
             _DataLayer = DataLayer.Create(Me, SynchronizingObject, False)
         End Sub
 
@@ -244,6 +240,49 @@ Namespace Business
 
             Return Successful
         End Function
+
+#Region " Add "
+
+        ''' <summary>
+        ''' Adds a new row and enters the Add editing state. With CheckSecurity, the current user
+        ''' needs the AddSecurityKey permission, or SecurityDenied is raised and nothing is added.
+        ''' </summary>
+        Public Sub Add(ByVal CheckSecurity As Boolean)
+            If CheckSecurity AndAlso Not CheckSecurityKey(_AddSecurityKey) Then
+                Exit Sub
+            End If
+
+            'Remember the row to go back to on Undo.
+            SaveCurrentRowIndex(False)
+            If NewRow() Then
+                _IsAddedRecord = True
+                SetEditingState(BusinessEditingState.Add)
+            End If
+        End Sub
+
+#End Region
+
+#Region " Edit "
+
+        ''' <summary>
+        ''' Enters the Edit editing state; with SetDirtyOnEdit the current row counts as changed
+        ''' at once. With CheckSecurity, the current user needs the EditSecurityKey permission, or
+        ''' SecurityDenied is raised and nothing changes.
+        ''' </summary>
+        Public Sub Edit(ByVal CheckSecurity As Boolean)
+            If CheckSecurity AndAlso Not CheckSecurityKey(_EditSecurityKey) Then
+                Exit Sub
+            End If
+
+            'Remember the row to go back to on Undo.
+            SaveCurrentRowIndex(False)
+            If _SetDirtyOnEdit AndAlso Count > 0 AndAlso CurrentRow.RowState = DataRowState.Unchanged Then
+                CurrentRow.SetModified()
+            End If
+            SetEditingState(BusinessEditingState.Edit)
+        End Sub
+
+#End Region
 
 #Region " Undo "
 
@@ -374,6 +413,67 @@ Namespace Business
             End If
         End Sub
 
+        ''' <summary>
+        ''' Undoes the changes for a form and returns the rows undone, as AfterUndo reports them
+        ''' (none when BeforeUndo cancels).
+        ''' </summary>
+        Friend Function UndoByForm(ByVal UndoType As BusinessUndoType) As AfterSaveUndoEventArgs
+            Dim result As New AfterSaveUndoEventArgs(0)
+            Dim afterUndoHandler As AfterUndoEventHandler = Sub(e As AfterSaveUndoEventArgs) result = e
+
+            AddHandler AfterUndo, afterUndoHandler
+            Try
+                Undo(UndoType)
+            Finally
+                RemoveHandler AfterUndo, afterUndoHandler
+            End Try
+            Return result
+        End Function
+
+#End Region
+
+#Region " SaveByForm "
+
+        ''' <summary>
+        ''' Saves the changed rows for a form. Keys the server gave new rows are pushed into the
+        ''' children's foreign keys; a transactional save is recorded for its rollback. The result
+        ''' is Saved, Cancel when BeforeSave cancelled, or NotComplete when a row failed, which also
+        ''' raises ErrorSaving.
+        ''' </summary>
+        Friend Function SaveByForm(ByVal Transactional As Boolean, ByVal TransactionKey As String) As SaveByFormResults
+            Dim results As SaveByFormResults
+
+            ResetPostPrePrimaryKeyValues()
+            results = _DataLayer.SaveByForm(_CurrentDataTable, Transactional, TransactionKey)
+
+            'A save that failed on a row (not in FireExceptions mode) reports only its exception.
+            If results.SaveUndoException IsNot Nothing AndAlso results.SaveUndoResult = SaveUndoResult.Saved Then
+                results = New SaveByFormResults(results.RowsAffected, SaveUndoResult.NotComplete, results.SaveUndoException)
+            End If
+
+            If _PrimaryKeyIsAutoIncremented Then
+                PushDataToChildren()
+            End If
+
+            Select Case results.SaveUndoResult
+                Case SaveUndoResult.Saved
+                    _SavedCurrentRowIndex = -1
+                    If Transactional Then
+                        _IsSavedOnTransaction = True
+                        SyncLock _BosOnTransaction
+                            If Not _BosOnTransaction.ContainsKey(_DataSourceKey & "|" & TransactionKey) Then
+                                _BosOnTransaction.Add(_DataSourceKey & "|" & TransactionKey, New List(Of BusinessLayer))
+                            End If
+                            _BosOnTransaction(_DataSourceKey & "|" & TransactionKey).Add(Me)
+                        End SyncLock
+                    End If
+                Case SaveUndoResult.NotComplete
+                    OnErrorSaving(New ErrorSavingEventArgs(results.RowsAffected, results.SaveUndoResult, results.SaveUndoException))
+            End Select
+
+            Return results
+        End Function
+
 #End Region
 
 #Region " RegisterForeignKey "
@@ -427,6 +527,17 @@ Namespace Business
             _CurrentDataTable.RejectChanges()
 
             'Reset collections, display latest record, refresh bound controls.
+            ForceNavigatedAndBoundRefresh(False)
+        End Sub
+
+#End Region
+
+#Region " Refresh "
+
+        ''' <summary>
+        ''' Shows the current row again in the bound controls, raising Navigated.
+        ''' </summary>
+        Public Sub Refresh()
             ForceNavigatedAndBoundRefresh(False)
         End Sub
 
@@ -507,6 +618,17 @@ Namespace Business
 #End Region
 
 #Region " Retrieval/Navigation "
+
+#Region " FillDataTable "
+
+        ''' <summary>
+        ''' Replaces the current table with the rows the query returns.
+        ''' </summary>
+        Public Sub FillDataTable(ByVal QueryInfo As QueryInformation)
+            ChangeCurrentDataTable(_DataLayer.GetDataTable(QueryInfo, _ReceiveQueryNotifications))
+        End Sub
+
+#End Region
 
 #Region " FillByPrimaryKey "
 
@@ -1138,6 +1260,17 @@ Namespace Business
             If Not _DependendUponBOs.Contains(parentBo) Then
                 _DependendUponBOs.Add(parentBo)
             End If
+        End Sub
+
+#End Region
+
+#Region " RemovePreSaveBusinessObject "
+
+        ''' <summary>
+        ''' Removes a business object from the ones saved before this one.
+        ''' </summary>
+        Public Sub RemovePreSaveBusinessObject(ByVal parentBo As BusinessLayer)
+            _DependendUponBOs.Remove(parentBo)
         End Sub
 
 #End Region

@@ -825,7 +825,7 @@ Namespace Business
 
     'BeforeSave event raising logic. 
     'Protected to allow derived classes to override.
-    Protected Overridable Sub OnBeforeSave(ByVal e As BeforeSaveUndoEventArgs)
+    Protected Overridable Sub OnBeforeSave(ByVal e As BeforeSaveUndoEventArgs) Handles _InternalDataLayer.BeforeSave
       RaiseEvent BeforeSave(e)
     End Sub
 
@@ -864,7 +864,7 @@ Namespace Business
 
     'AfterSave event raising logic. 
     'Protected to allow derived classes to override.
-    Protected Overridable Sub OnAfterSave(ByVal e As AfterSaveUndoEventArgs)
+    Protected Overridable Sub OnAfterSave(ByVal e As AfterSaveUndoEventArgs) Handles _InternalDataLayer.AfterSave
       RaiseEvent AfterSave(e)
     End Sub
 
@@ -1087,7 +1087,7 @@ Namespace Business
 
     ' ConcurrencyError event raising logic. 
     ' Protected to allow derived classes to override.
-    Protected Overridable Sub OnConcurrencyException(ByVal e As ConcurrencyExceptionEventArgs)
+    Protected Overridable Sub OnConcurrencyException(ByVal e As ConcurrencyExceptionEventArgs) Handles _InternalDataLayer.ConcurrencyException
       ' Raised directly, with no thread switch and no refresh of bound controls.
       RaiseEvent ConcurrencyException(e)
     End Sub

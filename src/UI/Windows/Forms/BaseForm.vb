@@ -8,7 +8,7 @@ Namespace UI.Windows.Forms
 #Region " BaseForm "
 Partial Public Class BaseForm
     Inherits System.Windows.Forms.Form
-    Implements System.Windows.Forms.IContainerControl
+    Implements IContainerControl
     Implements IErrorProviderHost
 
 #Region " Variable and Control Declarations "
@@ -1477,7 +1477,7 @@ Partial Public Class BaseForm
     ''' initialized twice. While SetIgnoreObjectInitOrder(True) is in effect, adds and removes are
     ''' both silently ignored.
     ''' </summary>
-    Public Sub AddObjectToInitOnLoad(ByVal ObjectToInit As IInitOnFormLoad)
+    Public Sub AddObjectToInitOnLoad(ByVal ObjectToInit As IInitOnFormLoad) Implements IContainerControl.AddObjectToInitOnLoad
         If Not _IgnoreObjectInitializationOrders Then _ObjectsToInitOnLoad.Add(ObjectToInit)
     End Sub
 
@@ -1507,7 +1507,7 @@ Partial Public Class BaseForm
     ''' <summary>
     ''' Event handlers are attached by default.
     ''' </summary>
-    Public Overridable Sub AddBusinessObject(ByVal BusinessObject As BusinessLayerBase)
+    Public Overridable Sub AddBusinessObject(ByVal BusinessObject As BusinessLayerBase) Implements IContainerControl.AddBusinessObject
         AddBusinessObject(BusinessObject, True)
     End Sub
 
