@@ -451,7 +451,8 @@ Namespace Business
                 results = New SaveByFormResults(results.RowsAffected, SaveUndoResult.NotComplete, results.SaveUndoException)
             End If
 
-            If _PrimaryKeyIsAutoIncremented Then
+            'Rows inserted with a temporary key got the server's key: the children take it too.
+            If _PrimaryKeyIsAutoIncremented AndAlso _PrimaryKeyPostPreSaveValues.Count > 0 Then
                 PushDataToChildren()
             End If
 
