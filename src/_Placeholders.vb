@@ -117,7 +117,7 @@ Namespace Data
         Public Property UseStoredProcedure As Boolean
         Public Property StoredProcedureName As String
         Public Property StoredProcedureParameterPrefix As String
-        Public Property ConcurrencyType As Business.ConcurrencyTypeOptions
+        Public Property ConcurrencyType As ConcurrencyTypeOptions
         Public ReadOnly Property Fields As List(Of String)
         Public ReadOnly Property RowVersionFields As List(Of String)
         Public ReadOnly Property WhereStatements As List(Of WhereStatement)
@@ -150,6 +150,13 @@ Namespace Data
         [In]
         IsInNumericList
         PrimaryKeyEquals
+    End Enum
+
+    Public Enum ConcurrencyTypeOptions
+        None
+        OptimisticAllFields
+        OptimisticRowVersion
+        OptimisticTimestamp
     End Enum
 
     Public Enum ConcurrencyExceptionHandlingOptions
@@ -204,17 +211,6 @@ Namespace Data
         RowConcurrencyFailedNoEvent
         RowConcurrencyFailedNotExists
         RowConcurrencyFailedValueMismatch
-    End Enum
-
-End Namespace
-
-Namespace Business
-
-    Public Enum ConcurrencyTypeOptions
-        None
-        OptimisticAllFields
-        OptimisticRowVersion
-        OptimisticTimestamp
     End Enum
 
 End Namespace

@@ -460,12 +460,14 @@ Namespace Business
                 Case SaveUndoResult.Saved
                     _SavedCurrentRowIndex = -1
                     If Transactional Then
+                        'TransactionRollback clears the flag again (ResetIsSavedOnTransactionFlagOnBusinessObjects).
+                        Dim transactionEntry As String = _DataSourceKey & "|" & TransactionKey
                         _IsSavedOnTransaction = True
                         SyncLock _BosOnTransaction
-                            If Not _BosOnTransaction.ContainsKey(_DataSourceKey & "|" & TransactionKey) Then
-                                _BosOnTransaction.Add(_DataSourceKey & "|" & TransactionKey, New List(Of BusinessLayer))
+                            If Not _BosOnTransaction.ContainsKey(transactionEntry) Then
+                                _BosOnTransaction.Add(transactionEntry, New List(Of BusinessLayer))
                             End If
-                            _BosOnTransaction(_DataSourceKey & "|" & TransactionKey).Add(Me)
+                            _BosOnTransaction(transactionEntry).Add(Me)
                         End SyncLock
                     End If
                 Case SaveUndoResult.NotComplete
