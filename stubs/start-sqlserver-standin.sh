@@ -3,12 +3,12 @@
 # --sql-mode=MSSQL, so it takes [bracketed] names, @parameters and SELECT @@IDENTITY. It listens on
 # 127.0.0.1 only (port 13306), keeps its data in /tmp/strataframe-sqlserver-standin, has a database
 # named dbo so [dbo].[Table] resolves, and a user stratatest (password stratatest) for the tests.
-# Does nothing when it is already running.
+# Does nothing when it is already running. STANDIN_PORT and STANDIN_DIR start a second one beside it.
 set -euo pipefail
 export PATH="$PATH:/usr/sbin:/sbin"
 
-port=13306
-dir=/tmp/strataframe-sqlserver-standin
+port=${STANDIN_PORT:-13306}
+dir=${STANDIN_DIR:-/tmp/strataframe-sqlserver-standin}
 sock=$dir/mysqld.sock
 
 ping() { mariadb-admin --no-defaults -S "$sock" -uroot ping >/dev/null 2>&1; }
