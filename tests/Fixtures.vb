@@ -16,7 +16,7 @@ Public Module Fixtures
     Public Sub CreateTables()
         If Not VelmeNex.StrataFrame.Data.DataBasics.DataSources.ContainsKey("") Then StandIn.Register("")
         StandIn.Run("DROP TABLE IF EXISTS Orders", "DROP TABLE IF EXISTS Customers",
-            "CREATE TABLE Customers (cust_pk INT AUTO_INCREMENT PRIMARY KEY, cust_Name NVARCHAR(50) NOT NULL, cust_City NVARCHAR(50) NULL)",
+            "CREATE TABLE Customers (cust_pk INT AUTO_INCREMENT PRIMARY KEY, cust_Name NVARCHAR(50) NOT NULL, cust_City NVARCHAR(50) NULL, cust_Photo LONGBLOB NULL)",
             "CREATE TABLE Orders (ord_pk INT AUTO_INCREMENT PRIMARY KEY, ord_cust_pk INT NOT NULL, ord_Item NVARCHAR(50) NOT NULL)",
             "INSERT INTO Customers (cust_Name, cust_City) VALUES ('Ann', 'Oslo'), ('Bob', 'Rome'), ('Cid', NULL)",
             "INSERT INTO Orders (ord_cust_pk, ord_Item) VALUES (1, 'Pen'), (1, 'Ink'), (2, 'Cup')")

@@ -82,10 +82,12 @@ Namespace Business
         End Class
 
         ''' <summary>
-        ''' The state of a blocking pull or push: the data pulled and the handle the caller waits on.
+        ''' The state of a blocking pull or push: the data pulled, the exception that stopped it, and the
+        ''' handle the caller waits on.
         ''' </summary>
         Private Class PushPullBlobSyncObject
             Public Property Data As Byte()
+            Public Property [Error] As Exception
             Public ReadOnly Property Handle As New System.Threading.ManualResetEvent(False)
         End Class
 

@@ -199,17 +199,15 @@ Partial Public Class BusinessLayer
     End Sub
 
     Private Sub PullBlobFieldThread(ByVal parameters As Object)
-        'Make sure the blob source is setup properly
-        If DataLayer.DataSources(_DataSourceKey).SupportsIncrementalBlobRetrieval = False Then
-            ' This check is outside the Try, so its exception never reaches the error callback. It
-            ' is thrown on the worker thread, not on the caller's thread.
-            Throw New NotSupportedException("The data source used by this business object does not support retrieving BLOB (VarBinary) fields in pieces.")
-        End If
-
         'Cast the value
         Dim params As PullBlobParameters = CType(parameters, PullBlobParameters)
 
         Try
+            'Make sure the blob source is setup properly
+            If DataLayer.DataSources(_DataSourceKey).SupportsIncrementalBlobRetrieval = False Then
+                Throw New NotSupportedException("The data source used by this business object does not support retrieving BLOB (VarBinary) fields in pieces.")
+            End If
+
             'Get the size of the field
             Dim length As Integer = GetBlobLengthFromDatabase(params.FieldName, params.Pk)
 
@@ -247,25 +245,23 @@ Partial Public Class BusinessLayer
             If params.ErrorCallback IsNot Nothing Then
                 InvokeErrorDelegate(params.ErrorCallback, params.Synchronized, ex, params.State)
             Else
-                ' Without an error callback the exception leaves the worker thread unhandled, and
-                ' .NET then ends the process.
+                ' Only an Async call without an error callback gets here: the exception leaves the
+                ' worker thread unhandled, and .NET then ends the process.
                 Throw
             End If
         End Try
     End Sub
 
     Private Sub PushBlobFieldThread(ByVal parameters As Object)
-        'Make sure the blob source is setup properly
-        If DataLayer.DataSources(_DataSourceKey).SupportsIncrementalBlobRetrieval = False Then
-            ' This check is outside the Try, so its exception never reaches the error callback. It
-            ' is thrown on the worker thread, not on the caller's thread.
-            Throw New NotSupportedException("The data source used by this business object does not support retrieving BLOB (VarBinary) fields in pieces.")
-        End If
-
         'Cast the value
         Dim params As PushBlobParameters = CType(parameters, PushBlobParameters)
 
         Try
+            'Make sure the blob source is setup properly
+            If DataLayer.DataSources(_DataSourceKey).SupportsIncrementalBlobRetrieval = False Then
+                Throw New NotSupportedException("The data source used by this business object does not support retrieving BLOB (VarBinary) fields in pieces.")
+            End If
+
             'Set Length
             Dim length As Integer = params.Data.Length
 
@@ -313,8 +309,8 @@ Partial Public Class BusinessLayer
             If params.ErrorCallback IsNot Nothing Then
                 InvokeErrorDelegate(params.ErrorCallback, params.Synchronized, ex, params.State)
             Else
-                ' Without an error callback the exception leaves the worker thread unhandled, and
-                ' .NET then ends the process.
+                ' Only an Async call without an error callback gets here: the exception leaves the
+                ' worker thread unhandled, and .NET then ends the process.
                 Throw
             End If
         End Try
@@ -337,6 +333,15 @@ Partial Public Class BusinessLayer
     ''' </summary>
     Private Sub PushBlobSyncComplete(ByVal state As Object)
         Dim ret As PushPullBlobSyncObject = CType(state, PushPullBlobSyncObject)
+        ret.Handle.Set()
+    End Sub
+
+    ''' <summary>
+    ''' This keeps the exception for the caller waiting in PullBlobField or PushBlobField, which throws it.
+    ''' </summary>
+    Private Sub BlobSyncError(ByVal ex As Exception, ByVal state As Object)
+        Dim ret As PushPullBlobSyncObject = CType(state, PushPullBlobSyncObject)
+        ret.Error = ex
         ret.Handle.Set()
     End Sub
 
@@ -609,10 +614,11 @@ Partial Public Class BusinessLayer
         Dim pullState As New PushPullBlobSyncObject()
 
         'Call the pull method
-        PullBlobFieldInternal(pk, fieldName, incrementSize, pullState, Nothing, AddressOf PullBlobSyncComplete, Nothing, False)
+        PullBlobFieldInternal(pk, fieldName, incrementSize, pullState, Nothing, AddressOf PullBlobSyncComplete, AddressOf BlobSyncError, False)
 
         'Wait for the handle to be set
         pullState.Handle.WaitOne()
+        If pullState.Error IsNot Nothing Then System.Runtime.ExceptionServices.ExceptionDispatchInfo.Capture(pullState.Error).Throw()
 
         'Return the data
         Return pullState.Data
@@ -628,10 +634,11 @@ Partial Public Class BusinessLayer
         Dim pushState As New PushPullBlobSyncObject()
 
         'Call the push method
-        PushBlobFieldInternal(pk, fieldName, data, incrementSize, pushState, Nothing, AddressOf PushBlobSyncComplete, Nothing, False)
+        PushBlobFieldInternal(pk, fieldName, data, incrementSize, pushState, Nothing, AddressOf PushBlobSyncComplete, AddressOf BlobSyncError, False)
 
         'Wait for the handle to be set
         pushState.Handle.WaitOne()
+        If pushState.Error IsNot Nothing Then System.Runtime.ExceptionServices.ExceptionDispatchInfo.Capture(pushState.Error).Throw()
     End Sub
 
     'These methods pull or push blobs asynchronously.
