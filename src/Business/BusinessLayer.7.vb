@@ -432,6 +432,21 @@ Namespace Business
 
 #End Region
 
+#Region " Save "
+
+        ''' <summary>
+        ''' Saves the changed rows. The business objects this one depends upon save first, so the
+        ''' keys the server gives them reach this one's rows before it saves.
+        ''' </summary>
+        Public Function Save() As SaveUndoResult
+            For Each DependentUponBO As BusinessLayer In _DependendUponBOs
+                DependentUponBO.Save()
+            Next
+            Return SaveByForm(False, String.Empty).SaveUndoResult
+        End Function
+
+#End Region
+
 #Region " SaveByForm "
 
         ''' <summary>
@@ -1125,6 +1140,7 @@ Namespace Business
             ' Indexes outside 0 to Count - 1 return False and leave the current row unchanged.
             If (Index >= 0 AndAlso Index <= Count - 1) Then
                 _CurrentRowIndex = Index
+                OnCurrentRowIndexMoved()
                 Exists = True
             End If
 

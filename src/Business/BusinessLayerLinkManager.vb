@@ -124,7 +124,7 @@ Namespace Business
         ''' <summary>
         ''' Gets or sets whether a new record will be added to TableLink when a record is added to Table2 to tie the new record in Table2 to the current record in Table1.
         ''' </summary>
-        <DefaultValue(False), Description("Determines whether a new record will be added to TableLink when a record is added to Table1 to tie the new record in Table2 to the current record in Table1.")> _
+        <DefaultValue(False), Description("Determines whether a new record will be added to TableLink when a record is added to Table2 to tie the new record in Table2 to the current record in Table1.")> _
         Public Property AddNewLinkRowOnTable2Add() As Boolean
             Get
                 Return _AddNewLinkRowOnTable2Add
@@ -574,9 +574,9 @@ Namespace Business
             ValidateProperties(True, False, True, "Retrieving of server assigned PK values from Table1")
 
             If _Table1.PrimaryKeyIsAutoIncremented = True Then
-                ' DataTable.Rows holds every row whatever the view shows, so link rows hidden by a
-                ' filter are remapped too.
-                For Each CurrentRow In _TableLink.CurrentDataTable.Rows
+                ' The table's rows are walked whatever the view shows, so link rows hidden by a
+                ' filter are remapped too; rows marked deleted are skipped, as they cannot be read.
+                For Each CurrentRow In _TableLink.CurrentDataTable.Select(Nothing, Nothing, DataViewRowState.CurrentRows)
                     PotentialPK = _Table1.GetPostSavePrimaryKeyValue(CurrentRow.Item(Me._ForeignKeyToTable1(0)))
                     ' A Nothing result from GetPostSavePrimaryKeyValue leaves the row's value as
                     ' it was.
@@ -758,7 +758,7 @@ Namespace Business
             ValidateProperties(False, True, True, "Retrieving of server assigned PK values from Table2")
 
             If _Table2.PrimaryKeyIsAutoIncremented = True Then
-                For Each CurrentRow In _TableLink.CurrentDataTable.Rows
+                For Each CurrentRow In _TableLink.CurrentDataTable.Select(Nothing, Nothing, DataViewRowState.CurrentRows)
                     PotentialPK = _Table2.GetPostSavePrimaryKeyValue(CurrentRow.Item(Me._ForeignKeyToTable2(0)))
                     If PotentialPK IsNot Nothing Then
                         CurrentRow.Item(Me._ForeignKeyToTable2(0)) = PotentialPK
@@ -977,6 +977,7 @@ Namespace Business
 
                 ' The Table1 expression is discarded before the Table2 one is built.
                 RowFilter = New StringBuilder(1024)
+                Index = 0
 
                 If _IsInTable2Fill = False AndAlso _IsInTable2Navigate = False AndAlso _IsInTable2Filter = False AndAlso _SyncTable2OnLinkNavigate = True Then
                     ValidateProperties(False, True, True, "Table2 Move()")
@@ -1082,6 +1083,7 @@ Namespace Business
                 End If
 
                 RowFilter = New StringBuilder(1024)
+                Index = 0
 
                 If _IsInTable2Fill = False AndAlso _IsInTable2Navigate = False AndAlso _IsInTable2Filter = False AndAlso _SyncTable2OnLinkNavigate = True Then
                     ValidateProperties(False, True, True, "Table2 Navigate()")
@@ -1471,7 +1473,7 @@ Namespace Business
             Dim LinkedTable1Rows As New List(Of DataRow)
             Dim LinkedTable2Rows As New List(Of DataRow)
 
-            ValidateProperties(True, True, True, "Create INNER JOIN")
+            ValidateProperties(True, True, True, "Create FULL OUTER JOIN")
             JoinTable.Columns.AddRange(CreateJoinColumns())
 
             TableLinkCurrentIndex = _TableLink.CurrentRowIndex
@@ -1823,7 +1825,7 @@ Namespace Business
             Dim ColumnList As New List(Of String)
             Dim ClearTableLink As Boolean = False
 
-            ValidateProperties(True, False, True, "Automatic TableLink Fill")
+            ValidateProperties(True, True, True, "Automatic TableLink Fill")
 
             ' CheckWithOneTable is True when Table1 takes part in the search.
             CheckWithOneTable = CheckTable1 AndAlso _Table1.Count > 0
@@ -2117,8 +2119,6 @@ Namespace Business
                     ' Walking Table1 moved it, so its position is put back.
                     _Table1.MoveAbsolute(CurrentRowIndex)
 
-                Case LinkManagerFilterTypeOptions.None
-                    ClearFilterTable2()
             End Select
 
 
@@ -2169,9 +2169,6 @@ Namespace Business
                     End If
 
                     _Table2.MoveAbsolute(CurrentRowIndex)
-
-                Case LinkManagerFilterTypeOptions.None
-                    ClearFilterTable2()
 
             End Select
 
