@@ -27,6 +27,7 @@ End Module
 ''' <summary>
 ''' The Customers table.
 ''' </summary>
+<Serializable()>
 Public Class CustomersBO
     Inherits BusinessLayer
 
@@ -96,6 +97,13 @@ Public Class CustomersBO
         Return New DataColumn() {New DataColumn("cust_pk", GetType(Integer)), New DataColumn("cust_Name", GetType(String)),
                                  New DataColumn("cust_City", GetType(String))}
     End Function
+
+    Public Sub New()
+    End Sub
+
+    Protected Sub New(ByVal info As System.Runtime.Serialization.SerializationInfo, ByVal context As System.Runtime.Serialization.StreamingContext)
+        MyBase.New(info, context)
+    End Sub
 
     Public Property cust_pk As Integer
         Get

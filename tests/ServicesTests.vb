@@ -70,9 +70,8 @@ Public Class MessageBoxTests
     Private Shared Function Answer(ByVal ShowBox As Func(Of MessageFunctionType), ByVal Press As String,
                                    Optional ByRef Shown As String = Nothing) As MessageFunctionType
         Dim Result As MessageFunctionType
-        Dim Failure As Exception = Nothing
         Dim Seen As String = Nothing
-        Dim Worker As New Thread(
+        RunOnStaThread(
             Sub()
                 Dim Clicker As New System.Windows.Forms.Timer With {.Interval = 50}
                 AddHandler Clicker.Tick,
@@ -90,17 +89,10 @@ Public Class MessageBoxTests
                 Clicker.Start()
                 Try
                     Result = ShowBox()
-                Catch ex As Exception
-                    Failure = ex
                 Finally
                     Clicker.Dispose()
                 End Try
-            End Sub)
-        Worker.SetApartmentState(ApartmentState.STA)
-        Worker.IsBackground = True
-        Worker.Start()
-        Assert.True(Worker.Join(TimeSpan.FromSeconds(30)), "The message box was not answered.")
-        If Failure IsNot Nothing Then Throw New Exception("Showing the box failed.", Failure)
+            End Sub, TimeSpan.FromSeconds(30), "The message box was not answered.")
         Shown = Seen
         Return Result
     End Function

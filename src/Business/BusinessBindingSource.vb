@@ -1,15 +1,32 @@
 Namespace Business
 
 	''' <summary>
-	''' The component that exposes a business object to Windows Forms binding; the generic
-	''' BusinessBindingSource(Of TSourceBO) derives from it for each business object class.
+	''' The component that exposes a business object to Windows Forms binding: a BindingSource over
+	''' the rows the business object shows (its CurrentView), given the new rows whenever the
+	''' business object's table is refilled. The generic BusinessBindingSource(Of TSourceBO)
+	''' derives from it for each business object class.
 	''' </summary>
-	Public MustInherit Class BusinessBindingSource : Inherits System.ComponentModel.Component
+	Public MustInherit Class BusinessBindingSource : Inherits System.Windows.Forms.BindingSource
 
 		''' <summary>
 		''' Gets or sets the business object this source exposes.
 		''' </summary>
 		Public Property BusinessObject() As BusinessLayer
+			Get
+				Return _BusinessObject
+			End Get
+			Set(ByVal value As BusinessLayer)
+				If _BusinessObject IsNot Nothing Then RemoveHandler _BusinessObject.CurrentDataTableRefilled, AddressOf ShowRows
+				_BusinessObject = value
+				If value IsNot Nothing Then AddHandler value.CurrentDataTableRefilled, AddressOf ShowRows
+				ShowRows()
+			End Set
+		End Property
+		Private _BusinessObject As BusinessLayer
+
+		Private Sub ShowRows()
+			DataSource = If(_BusinessObject Is Nothing, Nothing, _BusinessObject.CurrentView)
+		End Sub
 
 	End Class
 

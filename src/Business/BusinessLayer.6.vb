@@ -19,6 +19,7 @@ Imports System.IO
 Namespace Business
 
 #Region "Class Definition"
+<Serializable()> _
 Partial Public Class BusinessLayer
     Inherits BusinessLayerBase
     Implements ICustomTypeDescriptor, ISerializable, IDataErrorInfo, IInitOnFormLoad, IEditableObject
@@ -458,6 +459,7 @@ Partial Public Class BusinessLayer
         If DesignMode Then
             Return TypeDescriptor.GetProperties(Me, attributes, True)
         Else
+            InternalGetAdditionalPropertyDescriptors()
             Return PropertyDescriptors.ToCollection(Me)
         End If
     End Function
@@ -601,6 +603,30 @@ Partial Public Class BusinessLayer
         info.AddValue("_UpdateConcurrencyType", _UpdateConcurrencyType, GetType(ConcurrencyTypeOptions))
         info.AddValue("_UpdateStoredProcedureName", _UpdateStoredProcedureName, GetType(String))
         info.AddValue("_UpdateUsingStoredProcedure", _UpdateUsingStoredProcedure, GetType(Boolean))
+    End Sub
+
+    ''' <summary>
+    ''' Creates a business object from what GetObjectData wrote: its table, its current row and its
+    ''' settings, each key being the name of the field it is read back into.
+    ''' </summary>
+    Protected Sub New(ByVal info As SerializationInfo, ByVal context As StreamingContext)
+        Me.New()
+        For Each entry As SerializationEntry In info
+            If entry.Name = "_InternalCurrentDataTable" Then
+                If entry.Value IsNot Nothing Then
+                    _InternalCurrentDataTable = New DataTable()
+                    _InternalCurrentDataTable.ReadXml(New MemoryStream(DirectCast(entry.Value, Byte())))
+                    _InternalCurrentDataTable.AcceptChanges()
+                    AddHandler _InternalCurrentDataTable.DefaultView.ListChanged, AddressOf CurrentView_ListChanged
+                End If
+            ElseIf entry.Name = "_CurrentRowIndex" Then
+                _CurrentRowIndexInternal = CInt(entry.Value)
+            Else
+                GetType(BusinessLayer).GetField(entry.Name, BindingFlags.Instance Or BindingFlags.NonPublic).SetValue(Me, entry.Value)
+            End If
+        Next
+        'The current row index counts positions in the sorted view
+        RestoreCurrentDataTableSort()
     End Sub
 
     'These methods pull or push blobs in Synchronized form.
@@ -824,7 +850,9 @@ Partial Public Class BusinessLayer
         'Go to the first row with broken rules if AutoNavigateToFirstBrokenRow is set.
         If _AutoNavigateToFirstBrokenRow AndAlso iFirstRowWithBrokenRules <> -1 Then
             'Go to the first broken row.
-            Navigate(BusinessNavigationDirection.AbsolutePosition, iFirstRowWithBrokenRules, Nothing, False)
+            If Not Navigate(BusinessNavigationDirection.AbsolutePosition, iFirstRowWithBrokenRules, Nothing, False) Then
+                _CurrentRowIndex = iSaveCurrentRowIndex
+            End If
         Else
             'Restore the current row to the original.
             _CurrentRowIndex = iSaveCurrentRowIndex

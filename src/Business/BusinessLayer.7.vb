@@ -112,6 +112,11 @@ Namespace Business
             If (restoreEvents) Then
                 AddHandler _CurrentDataTable.DefaultView.ListChanged, AddressOf CurrentView_ListChanged
             End If
+            ' The value-changed handlers held back while paused run now, once for each field.
+            For Each queued As KeyValuePair(Of String, EventHandler) In _ChangedPropertiesDuringSave.ToList()
+                queued.Value.Invoke(GetPropertyDescriptor(queued.Key), EventArgs.Empty)
+            Next
+            _ChangedPropertiesDuringSave.Clear()
             ' IsDirtyChanged is raised with the current value so that listeners see any changes
             ' made while events were paused.
             OnIsDirtyChanged(IsDirty)
@@ -772,7 +777,7 @@ Namespace Business
 
         Public Overloads Sub FillByParentPrimaryKey(ByVal ParamArray ParentPrimaryKeys() As Integer)
             Dim key As Integer
-            Dim list As New List(Of Object)(ParentPrimaryKeys.Length - 1)
+            Dim list As New List(Of Object)(ParentPrimaryKeys.Length)
             For Each key In ParentPrimaryKeys
                 list.Add(key)
             Next
@@ -785,7 +790,7 @@ Namespace Business
 
         Public Overloads Sub FillByParentPrimaryKey(ByVal ParamArray ParentPrimaryKeys() As Long)
             Dim key As Long
-            Dim list As New List(Of Object)(ParentPrimaryKeys.Length - 1)
+            Dim list As New List(Of Object)(ParentPrimaryKeys.Length)
             For Each key In ParentPrimaryKeys
                 list.Add(key)
             Next
@@ -798,7 +803,7 @@ Namespace Business
 
         Public Overloads Sub FillByParentPrimaryKey(ByVal ParamArray ParentPrimaryKeys() As System.Guid)
             Dim key As System.Guid
-            Dim list As New List(Of Object)(ParentPrimaryKeys.Length - 1)
+            Dim list As New List(Of Object)(ParentPrimaryKeys.Length)
             For Each key In ParentPrimaryKeys
                 list.Add(key)
             Next
@@ -888,7 +893,7 @@ Namespace Business
 
         Public Overloads Function GetByParentPrimaryKey(ByVal ParamArray ParentPrimaryKeys() As Integer) As DataTable
             Dim key As Integer
-            Dim list As New List(Of Object)(ParentPrimaryKeys.Length - 1)
+            Dim list As New List(Of Object)(ParentPrimaryKeys.Length)
             For Each key In ParentPrimaryKeys
                 list.Add(key)
             Next
@@ -901,7 +906,7 @@ Namespace Business
 
         Public Overloads Function GetByParentPrimaryKey(ByVal ParamArray ParentPrimaryKeys() As Long) As DataTable
             Dim key As Long
-            Dim list As New List(Of Object)(ParentPrimaryKeys.Length - 1)
+            Dim list As New List(Of Object)(ParentPrimaryKeys.Length)
             For Each key In ParentPrimaryKeys
                 list.Add(key)
             Next
@@ -914,7 +919,7 @@ Namespace Business
 
         Public Overloads Function GetByParentPrimaryKey(ByVal ParamArray ParentPrimaryKeys() As System.Guid) As DataTable
             Dim key As System.Guid
-            Dim list As New List(Of Object)(ParentPrimaryKeys.Length - 1)
+            Dim list As New List(Of Object)(ParentPrimaryKeys.Length)
             For Each key In ParentPrimaryKeys
                 list.Add(key)
             Next
