@@ -112,6 +112,11 @@ Namespace Business
             If (restoreEvents) Then
                 AddHandler _CurrentDataTable.DefaultView.ListChanged, AddressOf CurrentView_ListChanged
             End If
+            ' The value-changed handlers held back while paused run now, once for each field.
+            For Each queued As KeyValuePair(Of String, EventHandler) In _ChangedPropertiesDuringSave.ToList()
+                queued.Value.Invoke(GetPropertyDescriptor(queued.Key), EventArgs.Empty)
+            Next
+            _ChangedPropertiesDuringSave.Clear()
             ' IsDirtyChanged is raised with the current value so that listeners see any changes
             ' made while events were paused.
             OnIsDirtyChanged(IsDirty)
@@ -787,7 +792,7 @@ Namespace Business
 
         Public Overloads Sub FillByParentPrimaryKey(ByVal ParamArray ParentPrimaryKeys() As Integer)
             Dim key As Integer
-            Dim list As New List(Of Object)(ParentPrimaryKeys.Length - 1)
+            Dim list As New List(Of Object)(ParentPrimaryKeys.Length)
             For Each key In ParentPrimaryKeys
                 list.Add(key)
             Next
@@ -800,7 +805,7 @@ Namespace Business
 
         Public Overloads Sub FillByParentPrimaryKey(ByVal ParamArray ParentPrimaryKeys() As Long)
             Dim key As Long
-            Dim list As New List(Of Object)(ParentPrimaryKeys.Length - 1)
+            Dim list As New List(Of Object)(ParentPrimaryKeys.Length)
             For Each key In ParentPrimaryKeys
                 list.Add(key)
             Next
@@ -813,7 +818,7 @@ Namespace Business
 
         Public Overloads Sub FillByParentPrimaryKey(ByVal ParamArray ParentPrimaryKeys() As System.Guid)
             Dim key As System.Guid
-            Dim list As New List(Of Object)(ParentPrimaryKeys.Length - 1)
+            Dim list As New List(Of Object)(ParentPrimaryKeys.Length)
             For Each key In ParentPrimaryKeys
                 list.Add(key)
             Next
@@ -903,7 +908,7 @@ Namespace Business
 
         Public Overloads Function GetByParentPrimaryKey(ByVal ParamArray ParentPrimaryKeys() As Integer) As DataTable
             Dim key As Integer
-            Dim list As New List(Of Object)(ParentPrimaryKeys.Length - 1)
+            Dim list As New List(Of Object)(ParentPrimaryKeys.Length)
             For Each key In ParentPrimaryKeys
                 list.Add(key)
             Next
@@ -916,7 +921,7 @@ Namespace Business
 
         Public Overloads Function GetByParentPrimaryKey(ByVal ParamArray ParentPrimaryKeys() As Long) As DataTable
             Dim key As Long
-            Dim list As New List(Of Object)(ParentPrimaryKeys.Length - 1)
+            Dim list As New List(Of Object)(ParentPrimaryKeys.Length)
             For Each key In ParentPrimaryKeys
                 list.Add(key)
             Next
@@ -929,7 +934,7 @@ Namespace Business
 
         Public Overloads Function GetByParentPrimaryKey(ByVal ParamArray ParentPrimaryKeys() As System.Guid) As DataTable
             Dim key As System.Guid
-            Dim list As New List(Of Object)(ParentPrimaryKeys.Length - 1)
+            Dim list As New List(Of Object)(ParentPrimaryKeys.Length)
             For Each key In ParentPrimaryKeys
                 list.Add(key)
             Next
