@@ -61,6 +61,46 @@ Namespace Business
 
 #End Region
 
+#Region " TransactionBegin "
+
+        ''' <summary>
+        ''' Begins a transaction on the data source under the transaction key "DEF_TRANS_KEY".
+        ''' </summary>
+        Public Shared Sub TransactionBegin(ByVal DataSourceKey As String, ByVal IsoLevel As IsolationLevel)
+            TransactionBegin(DataSourceKey, "DEF_TRANS_KEY", IsoLevel)
+        End Sub
+
+        ''' <summary>
+        ''' Begins a transaction on the data source under the transaction key; transactional saves
+        ''' with that key run in it until TransactionCommit or TransactionRollback.
+        ''' </summary>
+        Public Shared Sub TransactionBegin(ByVal DataSourceKey As String, ByVal TransactionKey As String, ByVal IsoLevel As IsolationLevel)
+            DataLayer.TransactionBegin(DataSourceKey, TransactionKey, IsoLevel)
+        End Sub
+
+#End Region
+
+#Region " TransactionCommit "
+
+        ''' <summary>
+        ''' Commits the transaction with the key "DEF_TRANS_KEY".
+        ''' </summary>
+        Public Shared Sub TransactionCommit(ByVal DataSourceKey As String)
+            TransactionCommit(DataSourceKey, "DEF_TRANS_KEY")
+        End Sub
+
+        ''' <summary>
+        ''' Commits the transaction; the rows saved in it are accepted, and the business objects
+        ''' saved in it show their own changes again through IsDirty.
+        ''' </summary>
+        Public Shared Sub TransactionCommit(ByVal DataSourceKey As String, ByVal TransactionKey As String)
+            ResetIsSavedOnTransactionFlagOnBusinessObjects(DataSourceKey, TransactionKey)
+
+            DataLayer.TransactionCommit(DataSourceKey, TransactionKey)
+        End Sub
+
+#End Region
+
 #Region " IncrementIgnoreDispose "
 
         Public Sub IncrementIgnoreDispose()
@@ -387,11 +427,12 @@ Namespace Business
             End If
 
             'Undo all changes on rows that match the specified filter criteria.
-            Dim rows As DataRow() = _CurrentDataTable.Select(undoFilter)
+            Dim rows As DataRow() = _CurrentDataTable.Select(undoFilter, "", DataViewRowState.Added Or DataViewRowState.ModifiedCurrent Or DataViewRowState.Deleted)
 
             For Each row As DataRow In rows
                 'Undo changes.
                 row.RejectChanges()
+                undoCount += 1
             Next
 
             If _CheckCurrentRowBeforeNavigate Then
@@ -432,24 +473,68 @@ Namespace Business
 
 #End Region
 
+#Region " Save "
+
+        ''' <summary>
+        ''' Saves the changed rows outside any transaction.
+        ''' </summary>
+        Public Function Save() As SaveUndoResult
+            Return Save(False, "")
+        End Function
+
+        ''' <summary>
+        ''' Saves the changed rows, in the transaction "DEF_TRANS_KEY" when Transactional is set.
+        ''' </summary>
+        Public Function Save(ByVal Transactional As Boolean) As SaveUndoResult
+            Return Save(Transactional, "DEF_TRANS_KEY")
+        End Function
+
+        ''' <summary>
+        ''' Saves the changed rows. The changed business objects added by AddPreSaveBusinessObject
+        ''' are saved first, so their new keys reach this object's foreign keys. Then the rules are
+        ''' checked (BrokenRules when one is broken) and the rows are written. The result is Saved
+        ''' (also when nothing had changed), Cancel when BeforeSave cancelled, or NotComplete when a
+        ''' row failed. A transactional save needs a transaction begun under the key.
+        ''' </summary>
+        Public Function Save(ByVal Transactional As Boolean, ByVal TransactionKey As String) As SaveUndoResult
+            Dim result As SaveUndoResult
+
+            For Each parentBo As BusinessLayer In _DependendUponBOs
+                If parentBo.IsDirty Then
+                    result = parentBo.Save(Transactional, TransactionKey)
+                    If result <> SaveUndoResult.Saved Then
+                        Return result
+                    End If
+                End If
+            Next
+
+            If Not CheckRules(True) Then
+                Return SaveUndoResult.BrokenRules
+            End If
+
+            result = SaveByForm(Transactional, TransactionKey, False).SaveUndoResult
+            If result = SaveUndoResult.Saved Then
+                SetEditingState(BusinessEditingState.None)
+            End If
+            Return result
+        End Function
+
+#End Region
+
 #Region " SaveByForm "
 
         ''' <summary>
-        ''' Saves the changed rows for a form. Keys the server gave new rows are pushed into the
-        ''' children's foreign keys; a transactional save is recorded for its rollback. The result
-        ''' is Saved, Cancel when BeforeSave cancelled, or NotComplete when a row failed, which also
-        ''' raises ErrorSaving.
+        ''' Saves the changed rows for a form (through the data layer's Save when FormSave is False).
+        ''' Keys the server gave new rows are pushed into the children's foreign keys; a
+        ''' transactional save is recorded for its commit or rollback. The result is Saved, Cancel
+        ''' when BeforeSave cancelled, or NotComplete when a row failed, which also raises
+        ''' ErrorSaving.
         ''' </summary>
-        Friend Function SaveByForm(ByVal Transactional As Boolean, ByVal TransactionKey As String) As SaveByFormResults
+        Friend Function SaveByForm(ByVal Transactional As Boolean, ByVal TransactionKey As String, Optional ByVal FormSave As Boolean = True) As SaveByFormResults
             Dim results As SaveByFormResults
 
             ResetPostPrePrimaryKeyValues()
-            results = _DataLayer.SaveByForm(_CurrentDataTable, Transactional, TransactionKey)
-
-            'A save that failed on a row (not in FireExceptions mode) reports only its exception.
-            If results.SaveUndoException IsNot Nothing AndAlso results.SaveUndoResult = SaveUndoResult.Saved Then
-                results = New SaveByFormResults(results.RowsAffected, SaveUndoResult.NotComplete, results.SaveUndoException)
-            End If
+            results = If(FormSave, _DataLayer.SaveByForm(_CurrentDataTable, Transactional, TransactionKey), _DataLayer.Save(_CurrentDataTable, Transactional, TransactionKey))
 
             'Rows inserted with a temporary key got the server's key: the children take it too.
             If _PrimaryKeyIsAutoIncremented AndAlso _PrimaryKeyPostPreSaveValues.Count > 0 Then
@@ -460,7 +545,7 @@ Namespace Business
                 Case SaveUndoResult.Saved
                     _SavedCurrentRowIndex = -1
                     If Transactional Then
-                        'TransactionRollback clears the flag again (ResetIsSavedOnTransactionFlagOnBusinessObjects).
+                        'TransactionCommit and TransactionRollback clear the flag again (ResetIsSavedOnTransactionFlagOnBusinessObjects).
                         Dim transactionEntry As String = _DataSourceKey & "|" & TransactionKey
                         _IsSavedOnTransaction = True
                         SyncLock _BosOnTransaction

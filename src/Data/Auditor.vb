@@ -1,11 +1,10 @@
-Imports Microsoft.Data.SqlClient
 Imports VelmeNex.StrataFrame.Business
 
 Namespace Data
     ''' <summary>
     ''' Records the updates and deletes of a business object, before they are saved, in the table
     ''' AuditTableName of its data source: one record per changed field of an updated row and
-    ''' one per deleted row.
+    ''' one per deleted row. Data\AuditRecords.sql, shipped beside the library, creates the table.
     ''' </summary>
     Public NotInheritable Class Auditor
 
@@ -41,18 +40,26 @@ Namespace Data
         End Sub
 
         Private Shared Sub InsertAuditRecord(ByVal BusinessObject As BusinessLayer, ByVal PrimaryKey As String, ByVal Action As String, ByVal FieldName As String, ByVal OldValue As Object, ByVal NewValue As Object)
-            Using command As New SqlCommand("INSERT INTO " & AuditTableName & " (TableName, PrimaryKey, Action, FieldName, OldValue, NewValue, UserName, ChangedOn) " &
-                                            "VALUES (@TableName, @PrimaryKey, @Action, @FieldName, @OldValue, @NewValue, @UserName, @ChangedOn)")
-                command.Parameters.AddWithValue("@TableName", BusinessObject.TableNameAndSchema)
-                command.Parameters.AddWithValue("@PrimaryKey", PrimaryKey)
-                command.Parameters.AddWithValue("@Action", Action)
-                command.Parameters.AddWithValue("@FieldName", If(CObj(FieldName), DBNull.Value))
-                command.Parameters.AddWithValue("@OldValue", If(OldValue Is Nothing OrElse OldValue Is DBNull.Value, DBNull.Value, CObj(Convert.ToString(OldValue))))
-                command.Parameters.AddWithValue("@NewValue", If(NewValue Is Nothing OrElse NewValue Is DBNull.Value, DBNull.Value, CObj(Convert.ToString(NewValue))))
-                command.Parameters.AddWithValue("@UserName", Environment.UserName)
-                command.Parameters.AddWithValue("@ChangedOn", DateTime.Now)
-                DataLayer.DataSources(BusinessObject.DataSourceKey).ExecuteNonQuery(command)
+            Dim source As DbDataSourceItem = DataLayer.DataSources(BusinessObject.DataSourceKey)
+            Using command As DbCommand = source.CreateCommand("INSERT INTO " & AuditTableName & " (TableName, PrimaryKey, Action, FieldName, OldValue, NewValue, UserName, ChangedOn) " &
+                                                              "VALUES (@TableName, @PrimaryKey, @Action, @FieldName, @OldValue, @NewValue, @UserName, @ChangedOn)")
+                AddParameter(command, "@TableName", BusinessObject.TableNameAndSchema)
+                AddParameter(command, "@PrimaryKey", PrimaryKey)
+                AddParameter(command, "@Action", Action)
+                AddParameter(command, "@FieldName", FieldName)
+                AddParameter(command, "@OldValue", If(OldValue Is Nothing OrElse OldValue Is DBNull.Value, Nothing, Convert.ToString(OldValue)))
+                AddParameter(command, "@NewValue", If(NewValue Is Nothing OrElse NewValue Is DBNull.Value, Nothing, Convert.ToString(NewValue)))
+                AddParameter(command, "@UserName", Environment.UserName)
+                AddParameter(command, "@ChangedOn", DateTime.Now)
+                source.ExecuteNonQuery(command)
             End Using
+        End Sub
+
+        Private Shared Sub AddParameter(ByVal Command As DbCommand, ByVal Name As String, ByVal Value As Object)
+            Dim param As DbParameter = Command.CreateParameter()
+            param.ParameterName = Name
+            param.Value = If(Value, DBNull.Value)
+            Command.Parameters.Add(param)
         End Sub
     End Class
 End Namespace

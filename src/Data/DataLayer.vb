@@ -742,6 +742,8 @@ Public Class DataLayer : Implements IDisposable
             Monitor.Enter(_DataSource.Transactions(TransactionKey))
             _DataSource.AddToTransactionTables(TransactionKey, TableToUpdate)
         End If
+        ' The transaction's lock is released however the save ends.
+        Try
 
         'Setup the list of flags and statuses that are used for the save
         ResetFlags()
@@ -789,6 +791,10 @@ Public Class DataLayer : Implements IDisposable
         End If
 
         'At this point all threads have completed.
+        'Rows never handed out, because an earlier row failed, were not saved: a row error keeps them pending.
+        For Index As Integer = _UpdatingTablePosition To _UpdatingRecords.Length - 1
+            AddRowError(_UpdatingRecords(Index), "The row was not saved because an earlier row failed.")
+        Next
         'If any post save 1-row errors occured, we need to update the table's save result and flag the offending rows with the errors
         If _RowErrors.ContainsKey(TableToUpdate) AndAlso _RowErrors(TableToUpdate).Count > 0 Then
             ' Row errors reported through AddRowError turn an otherwise unchanged result into a
@@ -807,6 +813,7 @@ Public Class DataLayer : Implements IDisposable
         'Check if any save errors have occured.
         If _SaveErrors.Count > 0 Then
             'Some type of save error has occured. Handle it/throw exception.
+            _SaveResult = SaveUndoResult.SavePartiallySuccessful
             _SaveException = DataLayerSavingException.CreateNew(_SaveErrors)
 
             ' In FireExceptions mode the method throws here, so neither the final AcceptChanges
@@ -825,9 +832,11 @@ Public Class DataLayer : Implements IDisposable
             AcceptChangesOnTable(TableToUpdate)
         End If
 
+        Finally
         If Transactional Then
             Monitor.Exit(_DataSource.Transactions(TransactionKey))
         End If
+        End Try
 
         Return _UpdatingTableRowsAffected
     End Function
@@ -848,9 +857,9 @@ Public Class DataLayer : Implements IDisposable
 
         Dim RecordToUpdate As DataRow = GetNextRowForUpdate()
 
-        ' The error count is checked before each row. Once any save error exists, every worker
+        ' GetNextRowForUpdate checks the error count. Once any save error exists, every worker
         ' stops at its next row unless the mode is ContinueOnError.
-        While RecordToUpdate IsNot Nothing AndAlso (_SaveErrors.Count = 0 OrElse _ErrorSavingMode = ErrorSavingOptions.ContinueOnError)
+        While RecordToUpdate IsNot Nothing
             RecordRowsAffected = 0
             Try
                 Select Case RecordToUpdate.RowState
@@ -990,8 +999,9 @@ Public Class DataLayer : Implements IDisposable
     End Function
 
     ''' <summary>
-    ''' Returns Nothing once every row in the snapshot has been handed out, and at once when the
-    ''' snapshot is empty. Nothing ends the worker loop.
+    ''' Returns Nothing once every row in the snapshot has been handed out, at once when the
+    ''' snapshot is empty, and once a row has failed unless the mode is ContinueOnError. Nothing
+    ''' ends the worker loop.
     ''' </summary>
     Private Function GetNextRowForUpdate() As DataRow
         'Since ADO.NET is not thread safe, the retrieval of the next row to update
@@ -1001,7 +1011,7 @@ Public Class DataLayer : Implements IDisposable
 
         Dim FoundRow As DataRow = Nothing
         SyncLock _UpdatingTablePosition_Lock
-            If _UpdatingTablePosition < _UpdatingRecords.Length Then
+            If _UpdatingTablePosition < _UpdatingRecords.Length AndAlso (_SaveErrors.Count = 0 OrElse _ErrorSavingMode = ErrorSavingOptions.ContinueOnError) Then
                 FoundRow = _UpdatingRecords(_UpdatingTablePosition)
                 _UpdatingTablePosition += 1
             End If
@@ -1478,7 +1488,9 @@ Public Class DataLayer : Implements IDisposable
         RaiseBeforeSaveEvent(BeforeArgs)
 
         Try
-            If Not (BeforeArgs.Cancel) Then
+            If BeforeArgs.Cancel Then
+                _SaveResult = SaveUndoResult.SaveCanceled
+            Else
                 NumberSaved = UpdateDataTable(TableToSave, Transactional, TransactionKey)
 
                 If _SaveResult = SaveUndoResult.NoChange Then

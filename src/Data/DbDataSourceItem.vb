@@ -534,7 +534,10 @@ Namespace Data
             End Using
         End Function
 
-        Private Function CreateCommand(ByVal Statement As String) As DbCommand
+        ''' <summary>
+        ''' Returns a command of this source's provider for the statement, without a connection.
+        ''' </summary>
+        Friend Function CreateCommand(ByVal Statement As String) As DbCommand
             Dim Command As DbCommand = _Factory.CreateCommand()
             Command.CommandText = Statement
             Return Command
