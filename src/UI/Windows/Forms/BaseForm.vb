@@ -1519,6 +1519,8 @@ Partial Public Class BaseForm
     ''' </summary>
     Public Overridable Sub AddBusinessObject(ByVal BusinessObject As BusinessLayerBase, ByVal AddEventHandlers As Boolean)
         _BusinessObjects.Add(DirectCast(BusinessObject, BusinessLayer))
+        ' As in the designer, the first business object registered becomes the primary one.
+        If _PrimaryBusinessObject Is Nothing Then _PrimaryBusinessObject = DirectCast(BusinessObject, BusinessLayer)
         If AddEventHandlers Then
             AddBusinessObjectHandlers(DirectCast(BusinessObject, BusinessLayer))
         End If
