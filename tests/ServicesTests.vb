@@ -105,7 +105,7 @@ Public Class MessageBoxTests
         Return Result
     End Function
 
-    Private Shared Function Descendants(ByVal Parent As Control) As List(Of Control)
+    Friend Shared Function Descendants(ByVal Parent As Control) As List(Of Control)
         Dim All As New List(Of Control)
         For Each Child As Control In Parent.Controls
             All.Add(Child)
