@@ -1300,6 +1300,8 @@ Partial Public Class BaseForm
         End If
 
         If _RememberFormLocation Then
+            ' A saved location is kept where it is: Mono applies a centring StartPosition after OnLoad.
+            If X <> Me.Location.X OrElse Y <> Me.Location.Y Then Me.StartPosition = FormStartPosition.Manual
             Me.Location = New System.Drawing.Point(X, Y)
         Else
             ' Centring is applied again because the size may just have been restored from the
@@ -1519,6 +1521,8 @@ Partial Public Class BaseForm
     ''' </summary>
     Public Overridable Sub AddBusinessObject(ByVal BusinessObject As BusinessLayerBase, ByVal AddEventHandlers As Boolean)
         _BusinessObjects.Add(DirectCast(BusinessObject, BusinessLayer))
+        ' As in the designer, the first business object registered becomes the primary one.
+        If _PrimaryBusinessObject Is Nothing Then _PrimaryBusinessObject = DirectCast(BusinessObject, BusinessLayer)
         If AddEventHandlers Then
             AddBusinessObjectHandlers(DirectCast(BusinessObject, BusinessLayer))
         End If
