@@ -21,8 +21,11 @@ export MONO_IOMAP=all
 # The data tests reach SQL Server's stand-in (see the README).
 bash stubs/start-sqlserver-standin.sh || exit 1
 
+# The example is built too, so that it keeps up with the library.
+dotnet build example/Example.vbproj -nologo -v q || exit 1
+
 out=$(mktemp)
-dotnet test tests/VelmeNexStrataFrame.Tests.vbproj -nologo 2>&1 | tee "$out"
+timeout 1800 dotnet test tests/VelmeNexStrataFrame.Tests.vbproj -nologo 2>&1 | tee "$out"
 rc=${PIPESTATUS[0]}
 line=$(grep -E "Failed: +[0-9]+, Passed: +[0-9]+" "$out" | tail -1)
 if [ -n "$line" ]; then
