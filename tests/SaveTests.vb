@@ -24,14 +24,21 @@ Public Class SaveTests
         ''' The number of customers in a city, read with ExecuteScalar.
         ''' </summary>
         Public Function CountIn(ByVal City As String) As Integer
-            Return CInt(ExecuteScalar("SELECT COUNT(*) FROM [dbo].[Customers] WHERE cust_City = '" & City & "'"))
+            Using Command As New MySqlConnector.MySqlCommand("SELECT COUNT(*) FROM [dbo].[Customers] WHERE cust_City = @City")
+                Command.Parameters.AddWithValue("@City", City)
+                Return CInt(ExecuteScalar(Command))
+            End Using
         End Function
 
         ''' <summary>
         ''' Moves every customer of a city to another, with ExecuteNonQuery.
         ''' </summary>
         Public Function Move(ByVal FromCity As String, ByVal ToCity As String) As Integer
-            Return ExecuteNonQuery("UPDATE [dbo].[Customers] SET cust_City = '" & ToCity & "' WHERE cust_City = '" & FromCity & "'")
+            Using Command As New MySqlConnector.MySqlCommand("UPDATE [dbo].[Customers] SET cust_City = @ToCity WHERE cust_City = @FromCity")
+                Command.Parameters.AddWithValue("@ToCity", ToCity)
+                Command.Parameters.AddWithValue("@FromCity", FromCity)
+                Return ExecuteNonQuery(Command)
+            End Using
         End Function
     End Class
 
