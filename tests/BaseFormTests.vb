@@ -262,6 +262,7 @@ Public Class BaseFormTests
                 Form.Customers.RequiredFields.Clear()
                 Form.Add()
                 Form.Customers.CurrentRow("cust_Name") = DBNull.Value
+                AddHandler Form.ErrorSaving, Sub(e) Assert.Equal(SaveUndoResult.NotComplete, e.SaveUndoResult)
                 Assert.Equal(SaveUndoResult.NotComplete, Form.Save())
             End Sub, "Yes", "OK", "OK", "OK")
         Assert.Equal(4, Shown.Count)

@@ -1937,6 +1937,7 @@ Partial Public Class BaseForm
                     AfterSaveArgs.AddToTotalRowsAffected(SaveByFormResult.RowsAffected)
                     If SaveByFormResult.SaveUndoResult <> Data.SaveUndoResult.Saved Then
                         AfterSaveArgs.SetSaveUndoResult(SaveByFormResult.SaveUndoResult)
+                        ErrorSavingArgs.SetSaveUndoResult(SaveByFormResult.SaveUndoResult)
                         With SaveByFormResult
                             ErrorSavingArgs.AddBusinessObjectResult(CurrentBO, _
                                 New ErrorSavingEventArgs(.RowsAffected, .SaveUndoResult, .SaveUndoException))
