@@ -139,74 +139,11 @@ End Class
 ''' The Orders table; each order belongs to a customer through ord_cust_pk.
 ''' </summary>
 Public Class OrdersBO
-    Inherits BusinessLayer
+    Inherits TableBO
 
-    Private Shared ReadOnly _Descriptors As New PropertyDescriptorDictionary()
-    Private Shared ReadOnly _Fields As New List(Of String) From {"ord_pk", "ord_cust_pk", "ord_Item"}
-    Private Shared ReadOnly _DbTypes As New Dictionary(Of String, DbType) From {
-        {"ord_pk", DbType.Int32}, {"ord_cust_pk", DbType.Int32}, {"ord_Item", DbType.String}}
-    Private Shared ReadOnly _Lengths As New Dictionary(Of String, Integer) From {{"ord_pk", 4}, {"ord_cust_pk", 4}, {"ord_Item", 50}}
-    Private Shared ReadOnly _NativeTypes As New Dictionary(Of String, Integer) From {
-        {"ord_pk", SqlDbType.Int}, {"ord_cust_pk", SqlDbType.Int}, {"ord_Item", SqlDbType.NVarChar}}
-
-    Public Overrides ReadOnly Property TableName As String
-        Get
-            Return "Orders"
-        End Get
-    End Property
-
-    Public Overrides ReadOnly Property TableSchema As String
-        Get
-            Return "dbo"
-        End Get
-    End Property
-
-    Public Overrides ReadOnly Property PrimaryKeyFields As String()
-        Get
-            Return New String() {"ord_pk"}
-        End Get
-    End Property
-
-    Public Overrides ReadOnly Property AllFieldsList As List(Of String)
-        Get
-            Return _Fields
-        End Get
-    End Property
-
-    Public Overrides ReadOnly Property FieldDbTypes As Dictionary(Of String, DbType)
-        Get
-            Return _DbTypes
-        End Get
-    End Property
-
-    Public Overrides ReadOnly Property FieldLengths As Dictionary(Of String, Integer)
-        Get
-            Return _Lengths
-        End Get
-    End Property
-
-    Public Overrides ReadOnly Property FieldNativeDbTypes As Dictionary(Of String, Integer)
-        Get
-            Return _NativeTypes
-        End Get
-    End Property
-
-    Public Overrides ReadOnly Property FieldPermissionKeys As Dictionary(Of String, String)
-        Get
-            Return New Dictionary(Of String, String)
-        End Get
-    End Property
-
-    Protected Overrides ReadOnly Property PropertyDescriptors As PropertyDescriptorDictionary
-        Get
-            Return _Descriptors
-        End Get
-    End Property
-
-    Protected Overrides Function CreateTableSchema() As DataColumn()
-        Return New DataColumn() {New DataColumn("ord_pk", GetType(Integer)), New DataColumn("ord_cust_pk", GetType(Integer)),
-                                 New DataColumn("ord_Item", GetType(String))}
-    End Function
+    Public Sub New()
+        MyBase.New("Orders", "ord_pk", "ord_cust_pk", "ord_Item")
+    End Sub
 
     Public Property ord_pk As Integer
         Get
@@ -234,5 +171,85 @@ Public Class OrdersBO
             CurrentRow("ord_Item") = value
         End Set
     End Property
+
+End Class
+
+''' <summary>
+''' What the tests' plainer business objects share: the key first, the fields ending in _pk are INT and the
+''' others NVARCHAR(50).
+''' </summary>
+Public MustInherit Class TableBO
+    Inherits BusinessLayer
+
+    Private ReadOnly _Table As String
+    Private ReadOnly _Fields As List(Of String)
+    Private ReadOnly _Descriptors As New PropertyDescriptorDictionary()
+
+    Protected Sub New(ByVal Table As String, ByVal ParamArray Fields() As String)
+        _Table = Table
+        _Fields = New List(Of String)(Fields)
+    End Sub
+
+    Private Function IsKey(ByVal Field As String) As Boolean
+        Return Field.EndsWith("_pk")
+    End Function
+
+    Public Overrides ReadOnly Property TableName As String
+        Get
+            Return _Table
+        End Get
+    End Property
+
+    Public Overrides ReadOnly Property TableSchema As String
+        Get
+            Return "dbo"
+        End Get
+    End Property
+
+    Public Overrides ReadOnly Property PrimaryKeyFields As String()
+        Get
+            Return New String() {_Fields(0)}
+        End Get
+    End Property
+
+    Public Overrides ReadOnly Property AllFieldsList As List(Of String)
+        Get
+            Return _Fields
+        End Get
+    End Property
+
+    Public Overrides ReadOnly Property FieldDbTypes As Dictionary(Of String, DbType)
+        Get
+            Return _Fields.ToDictionary(Function(Field) Field, Function(Field) If(IsKey(Field), DbType.Int32, DbType.String))
+        End Get
+    End Property
+
+    Public Overrides ReadOnly Property FieldLengths As Dictionary(Of String, Integer)
+        Get
+            Return _Fields.ToDictionary(Function(Field) Field, Function(Field) If(IsKey(Field), 4, 50))
+        End Get
+    End Property
+
+    Public Overrides ReadOnly Property FieldNativeDbTypes As Dictionary(Of String, Integer)
+        Get
+            Return _Fields.ToDictionary(Function(Field) Field, Function(Field) CInt(If(IsKey(Field), SqlDbType.Int, SqlDbType.NVarChar)))
+        End Get
+    End Property
+
+    Public Overrides ReadOnly Property FieldPermissionKeys As Dictionary(Of String, String)
+        Get
+            Return New Dictionary(Of String, String)
+        End Get
+    End Property
+
+    Protected Overrides ReadOnly Property PropertyDescriptors As PropertyDescriptorDictionary
+        Get
+            Return _Descriptors
+        End Get
+    End Property
+
+    Protected Overrides Function CreateTableSchema() As DataColumn()
+        Return _Fields.Select(Function(Field) New DataColumn(Field, If(IsKey(Field), GetType(Integer), GetType(String)))).ToArray()
+    End Function
 
 End Class

@@ -147,90 +147,10 @@ Public Class LinkManagerTests
 End Class
 
 ''' <summary>
-''' What the school's business objects share: the key first, the fields ending in _pk are INT and the
-''' others NVARCHAR(50).
-''' </summary>
-Public MustInherit Class SchoolBO
-    Inherits BusinessLayer
-
-    Private ReadOnly _Table As String
-    Private ReadOnly _Fields As List(Of String)
-    Private ReadOnly _Descriptors As New PropertyDescriptorDictionary()
-
-    Protected Sub New(ByVal Table As String, ByVal ParamArray Fields() As String)
-        _Table = Table
-        _Fields = New List(Of String)(Fields)
-    End Sub
-
-    Private Function IsKey(ByVal Field As String) As Boolean
-        Return Field.EndsWith("_pk")
-    End Function
-
-    Public Overrides ReadOnly Property TableName As String
-        Get
-            Return _Table
-        End Get
-    End Property
-
-    Public Overrides ReadOnly Property TableSchema As String
-        Get
-            Return "dbo"
-        End Get
-    End Property
-
-    Public Overrides ReadOnly Property PrimaryKeyFields As String()
-        Get
-            Return New String() {_Fields(0)}
-        End Get
-    End Property
-
-    Public Overrides ReadOnly Property AllFieldsList As List(Of String)
-        Get
-            Return _Fields
-        End Get
-    End Property
-
-    Public Overrides ReadOnly Property FieldDbTypes As Dictionary(Of String, DbType)
-        Get
-            Return _Fields.ToDictionary(Function(Field) Field, Function(Field) If(IsKey(Field), DbType.Int32, DbType.String))
-        End Get
-    End Property
-
-    Public Overrides ReadOnly Property FieldLengths As Dictionary(Of String, Integer)
-        Get
-            Return _Fields.ToDictionary(Function(Field) Field, Function(Field) If(IsKey(Field), 4, 50))
-        End Get
-    End Property
-
-    Public Overrides ReadOnly Property FieldNativeDbTypes As Dictionary(Of String, Integer)
-        Get
-            Return _Fields.ToDictionary(Function(Field) Field, Function(Field) CInt(If(IsKey(Field), SqlDbType.Int, SqlDbType.NVarChar)))
-        End Get
-    End Property
-
-    Public Overrides ReadOnly Property FieldPermissionKeys As Dictionary(Of String, String)
-        Get
-            Return New Dictionary(Of String, String)
-        End Get
-    End Property
-
-    Protected Overrides ReadOnly Property PropertyDescriptors As PropertyDescriptorDictionary
-        Get
-            Return _Descriptors
-        End Get
-    End Property
-
-    Protected Overrides Function CreateTableSchema() As DataColumn()
-        Return _Fields.Select(Function(Field) New DataColumn(Field, If(IsKey(Field), GetType(Integer), GetType(String)))).ToArray()
-    End Function
-
-End Class
-
-''' <summary>
 ''' The Students table.
 ''' </summary>
 Public Class StudentsBO
-    Inherits SchoolBO
+    Inherits TableBO
 
     Public Sub New()
         MyBase.New("Students", "stu_pk", "stu_Name")
@@ -241,7 +161,7 @@ End Class
 ''' The Courses table.
 ''' </summary>
 Public Class CoursesBO
-    Inherits SchoolBO
+    Inherits TableBO
 
     Public Sub New()
         MyBase.New("Courses", "crs_pk", "crs_Title")
@@ -252,7 +172,7 @@ End Class
 ''' The Enrolments table: a student taking a course.
 ''' </summary>
 Public Class EnrolmentsBO
-    Inherits SchoolBO
+    Inherits TableBO
 
     Public Sub New()
         MyBase.New("Enrolments", "enr_pk", "enr_stu_pk", "enr_crs_pk")

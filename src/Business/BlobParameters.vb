@@ -30,16 +30,15 @@ Namespace Business
 #Region " BLOB Parameters "
 
         ''' <summary>
-        ''' The arguments of a pull, handed to its worker thread.
+        ''' The arguments a pull and a push share, handed to the worker thread.
         ''' </summary>
-        Private Class PullBlobParameters
-            Public Sub New(ByVal Pk As PrimaryKeyValue, ByVal FieldName As String, ByVal IncrementSize As Integer, ByVal State As Object, ByVal ProgressCallback As BlobProgressDelegate, ByVal CompleteCallback As BlobPullCompleteDelegate, ByVal ErrorCallback As BlobErrorDelegate, ByVal Synchronized As Boolean)
+        Private MustInherit Class BlobParameters
+            Protected Sub New(ByVal Pk As PrimaryKeyValue, ByVal FieldName As String, ByVal IncrementSize As Integer, ByVal State As Object, ByVal ProgressCallback As BlobProgressDelegate, ByVal ErrorCallback As BlobErrorDelegate, ByVal Synchronized As Boolean)
                 Me.Pk = Pk
                 Me.FieldName = FieldName
                 Me.IncrementSize = IncrementSize
                 Me.State = State
                 Me.ProgressCallback = ProgressCallback
-                Me.CompleteCallback = CompleteCallback
                 Me.ErrorCallback = ErrorCallback
                 Me.Synchronized = Synchronized
             End Sub
@@ -49,36 +48,38 @@ Namespace Business
             Public ReadOnly Property IncrementSize As Integer
             Public ReadOnly Property State As Object
             Public ReadOnly Property ProgressCallback As BlobProgressDelegate
-            Public ReadOnly Property CompleteCallback As BlobPullCompleteDelegate
             Public ReadOnly Property ErrorCallback As BlobErrorDelegate
             Public ReadOnly Property Synchronized As Boolean
         End Class
 
         ''' <summary>
-        ''' The arguments of a push, handed to its worker thread.
+        ''' The arguments of a pull.
         ''' </summary>
-        Private Class PushBlobParameters
-            Public Sub New(ByVal Pk As PrimaryKeyValue, ByVal FieldName As String, ByVal Data As Byte(), ByVal IncrementSize As Integer, ByVal State As Object, ByVal ProgressCallback As BlobProgressDelegate, ByVal CompleteCallback As BlobPushCompleteDelegate, ByVal ErrorCallback As BlobErrorDelegate, ByVal Synchronized As Boolean)
-                Me.Pk = Pk
-                Me.FieldName = FieldName
-                Me.Data = Data
-                Me.IncrementSize = IncrementSize
-                Me.State = State
-                Me.ProgressCallback = ProgressCallback
+        Private Class PullBlobParameters
+            Inherits BlobParameters
+
+            Public Sub New(ByVal Pk As PrimaryKeyValue, ByVal FieldName As String, ByVal IncrementSize As Integer, ByVal State As Object, ByVal ProgressCallback As BlobProgressDelegate, ByVal CompleteCallback As BlobPullCompleteDelegate, ByVal ErrorCallback As BlobErrorDelegate, ByVal Synchronized As Boolean)
+                MyBase.New(Pk, FieldName, IncrementSize, State, ProgressCallback, ErrorCallback, Synchronized)
                 Me.CompleteCallback = CompleteCallback
-                Me.ErrorCallback = ErrorCallback
-                Me.Synchronized = Synchronized
             End Sub
 
-            Public ReadOnly Property Pk As PrimaryKeyValue
-            Public ReadOnly Property FieldName As String
+            Public ReadOnly Property CompleteCallback As BlobPullCompleteDelegate
+        End Class
+
+        ''' <summary>
+        ''' The arguments of a push: the data too.
+        ''' </summary>
+        Private Class PushBlobParameters
+            Inherits BlobParameters
+
+            Public Sub New(ByVal Pk As PrimaryKeyValue, ByVal FieldName As String, ByVal Data As Byte(), ByVal IncrementSize As Integer, ByVal State As Object, ByVal ProgressCallback As BlobProgressDelegate, ByVal CompleteCallback As BlobPushCompleteDelegate, ByVal ErrorCallback As BlobErrorDelegate, ByVal Synchronized As Boolean)
+                MyBase.New(Pk, FieldName, IncrementSize, State, ProgressCallback, ErrorCallback, Synchronized)
+                Me.Data = Data
+                Me.CompleteCallback = CompleteCallback
+            End Sub
+
             Public ReadOnly Property Data As Byte()
-            Public ReadOnly Property IncrementSize As Integer
-            Public ReadOnly Property State As Object
-            Public ReadOnly Property ProgressCallback As BlobProgressDelegate
             Public ReadOnly Property CompleteCallback As BlobPushCompleteDelegate
-            Public ReadOnly Property ErrorCallback As BlobErrorDelegate
-            Public ReadOnly Property Synchronized As Boolean
         End Class
 
         ''' <summary>

@@ -826,25 +826,7 @@ Partial Public Class BusinessLayer
         ' it is either restored or moved to the first broken row.
         For iRowIndex = 0 To Count - 1
             _CurrentRowIndex = iRowIndex
-            CurrentRow.ClearErrors()
-            ' Errors are cleared on every row, but rules run only for added and modified rows.
-            ' Unchanged and deleted rows never collect broken rules.
-            If CurrentRow.RowState <> DataRowState.Unchanged AndAlso CurrentRow.RowState <> DataRowState.Deleted Then
-                'First, check the simple required fields
-                CheckRequiredFields()
-
-                'Trigger the object specific CheckRules procedure for this row
-                OnCheckRulesOnCurrentRow(New CheckRulesEventArgs)
-
-                'Add Errors
-                For Each rule As BrokenRule In _BrokenRules.ItemsByRowIndex(iRowIndex)
-                    ' A rule whose field name is not a column stays in _BrokenRules and still
-                    ' counts, but it is not attached to the row.
-                    If _CurrentDataTable.Columns.Contains(rule.FieldName) Then
-                        CurrentRow.SetColumnError(rule.FieldName, rule.Description)
-                    End If
-                Next
-
+            If CheckRulesOnCurrentRowIndex() Then
                 'Set if this is the first broken rule
                 If _BrokenRules.Count > 0 AndAlso iFirstRowWithBrokenRules = -1 Then
                     ' _BrokenRules was cleared before the loop and only checked rows add to it, so
@@ -877,6 +859,35 @@ Partial Public Class BusinessLayer
     End Function
 
     ''' <summary>
+    ''' Clears the current row's errors and, when the row is added or modified, checks its rules and
+    ''' attaches the broken ones to it. Returns whether the rules were checked.
+    ''' </summary>
+    Private Function CheckRulesOnCurrentRowIndex() As Boolean
+        CurrentRow.ClearErrors()
+        ' Errors are cleared on every row, but rules run only for added and modified rows.
+        ' Unchanged and deleted rows never collect broken rules.
+        If CurrentRow.RowState = DataRowState.Unchanged OrElse CurrentRow.RowState = DataRowState.Deleted Then
+            Return False
+        End If
+
+        'First, check the simple required fields
+        CheckRequiredFields()
+
+        'Trigger the object specific CheckRules procedure for this row
+        OnCheckRulesOnCurrentRow(New CheckRulesEventArgs)
+
+        'Add Errors
+        For Each rule As BrokenRule In _BrokenRules.ItemsByRowIndex(_CurrentRowIndex)
+            ' A rule whose field name is not a column stays in _BrokenRules and still
+            ' counts, but it is not attached to the row.
+            If _CurrentDataTable.Columns.Contains(rule.FieldName) Then
+                CurrentRow.SetColumnError(rule.FieldName, rule.Description)
+            End If
+        Next
+        Return True
+    End Function
+
+    ''' <summary>
     ''' Checks the rules of the current row only, the way CheckRules checks each row. Returns True
     ''' when the row has no broken rule or a BusinessRulesChecked handler lets it pass.
     ''' </summary>
@@ -889,16 +900,7 @@ Partial Public Class BusinessLayer
         _IsCheckingRules = True
 
         _BrokenRules.Clear(rowIndex)
-        CurrentRow.ClearErrors()
-        If CurrentRow.RowState <> DataRowState.Unchanged AndAlso CurrentRow.RowState <> DataRowState.Deleted Then
-            CheckRequiredFields()
-            OnCheckRulesOnCurrentRow(New CheckRulesEventArgs)
-            For Each rule As BrokenRule In _BrokenRules.ItemsByRowIndex(rowIndex)
-                If _CurrentDataTable.Columns.Contains(rule.FieldName) Then
-                    CurrentRow.SetColumnError(rule.FieldName, rule.Description)
-                End If
-            Next
-        End If
+        CheckRulesOnCurrentRowIndex()
 
         Dim isValid As Boolean = (_BrokenRules.CountByRowIndex(rowIndex) = 0) Or ShowBrokenRules(RaiseCheckedEvent)
 
