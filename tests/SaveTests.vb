@@ -201,6 +201,23 @@ Public Class SaveTests
         Assert.Equal("4", Db("SELECT ord_cust_pk FROM Orders WHERE ord_Item = 'Mug'"))
     End Sub
 
+    <Fact>
+    Public Sub ARegisteredForeignKeyTakesTheParentsSavedKey()
+        Fixtures.CreateTables()
+        Dim customers As New CustomersBO()
+        Dim orders As New OrdersBO()
+        customers.RegisterForeignKey(orders, "ord_cust_pk")
+        customers.Add(False)
+        customers.cust_Name = "Dan"
+        orders.Add(False)
+        orders.ord_cust_pk = customers.cust_pk
+        orders.ord_Item = "Mug"
+
+        Assert.Equal(SaveUndoResult.Saved, orders.Save())
+        Assert.Equal(4, orders.ord_cust_pk)
+        Assert.Equal("4", Db("SELECT ord_cust_pk FROM Orders WHERE ord_Item = 'Mug'"))
+    End Sub
+
 #End Region
 
 #Region " Transactions, error modes, mistakes "

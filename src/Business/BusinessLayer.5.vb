@@ -366,31 +366,36 @@ Namespace Business
 
         ''' <summary>
         ''' Replaces each child row's foreign key that holds a pre-save primary key value with the
-        ''' matching post-save value. Only the first foreign key field is used, which is why a
-        ''' composite primary key throws.
+        ''' matching post-save value, in the children's first foreign key field and in the fields
+        ''' registered by RegisterForeignKey. A composite primary key throws.
         ''' </summary>
         Private Sub PushDataToChildren()
             Dim RelatedBOs As BusinessLayer
             Dim ptrRow As DataRow
             Dim preSaveIDValue As Integer
             Dim strQuery As String = ""
+            Dim foreignKeys As New List(Of ForeignKeyInfo)(_RegisteredForeignKeys)
 
             If PrimaryKeyFields.Length > 1 Then
                 Throw New BusinessLayerException("The PrimaryKeyIsAutoIncremented property on business object [" & Site.Name & "] cannot be set to True because the PrimaryKeyField property contains more than one field.")
             End If
 
             For Each RelatedBOs In _ChildBusinessObjects
-                With RelatedBOs
+                foreignKeys.Add(New ForeignKeyInfo(RelatedBOs, RelatedBOs._ParentRelationship.ForeignKeyField(0)))
+            Next
+
+            For Each fk As ForeignKeyInfo In foreignKeys
+                With fk.BusinessObject
                     For preSaveIDValue = 0 To _PrimaryKeyPostPreSaveValues.Count - 1
-                        ' The value is quoted as text: with a ForeignKeyField(0) of ParentID and a
+                        ' The value is quoted as text: with a foreign key field of ParentID and a
                         ' pre-save value of -1, the filter is ParentID='-1'.
-                        strQuery = ._ParentRelationship.ForeignKeyField(0) & "='" & _PrimaryKeyPostPreSaveValues.PreValue(preSaveIDValue).ToString & "'"
+                        strQuery = fk.ForeignKeyField & "='" & _PrimaryKeyPostPreSaveValues.PreValue(preSaveIDValue).ToString & "'"
                         ' Select returns an array, so changing the filtered column inside the loop
                         ' does not disturb the enumeration.
                         For Each ptrRow In ._CurrentDataTable.Select(strQuery)
                             ' Rows were found by PreValue; the indexer's value is what gets
                             ' written.
-                            ptrRow(._ParentRelationship.ForeignKeyField(0)) = _PrimaryKeyPostPreSaveValues(preSaveIDValue)
+                            ptrRow(fk.ForeignKeyField) = _PrimaryKeyPostPreSaveValues(preSaveIDValue)
                         Next
                     Next
                 End With
