@@ -188,6 +188,25 @@ Public Class BaseFormTests
     End Sub
 
     <Fact>
+    Public Sub SaveSavesWhatAnObjectDependsUponFirstWhateverTheRegistrationOrder()
+        Run(Sub()
+                Using Form As New BaseForm()
+                    Dim Orders As New OrdersBO With {.ParentContainer = Form}
+                    Dim Customers As New CustomersBO With {.ParentContainer = Form}
+                    Customers.RegisterForeignKey(Orders, "ord_cust_pk")
+                    Customers.Add(False)
+                    Customers.cust_Name = "Dan"
+                    Orders.Add(False)
+                    Orders.ord_cust_pk = Customers.cust_pk
+                    Orders.ord_Item = "Mug"
+
+                    Assert.Equal(SaveUndoResult.Saved, Form.Save())
+                    Assert.Equal("4", Convert.ToString(StandIn.Run("SELECT ord_cust_pk FROM Orders WHERE ord_Item = 'Mug'")))
+                End Using
+            End Sub)
+    End Sub
+
+    <Fact>
     Public Sub NavigatesTheObjectsTheNavigateTypeSelectsAndReportsWhereItIs()
         Run(Sub()
                 Dim Form As CustomerForm = Open()

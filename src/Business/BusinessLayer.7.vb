@@ -529,14 +529,24 @@ Namespace Business
 #Region " SaveByForm "
 
         ''' <summary>
-        ''' Saves the changed rows for a form (through the data layer's Save when FormSave is False).
-        ''' Keys the server gave new rows are pushed into the children's foreign keys; a
-        ''' transactional save is recorded for its commit or rollback. The result is Saved, Cancel
-        ''' when BeforeSave cancelled, or NotComplete when a row failed, which also raises
-        ''' ErrorSaving.
+        ''' Saves the changed rows for a form (through the data layer's Save when FormSave is False),
+        ''' after the changed business objects this one depends upon, as Save does; a failed result
+        ''' of theirs is returned. Keys the server gave new rows are pushed into the children's
+        ''' foreign keys; a transactional save is recorded for its commit or rollback. The result is
+        ''' Saved, Cancel when BeforeSave cancelled, or NotComplete when a row failed, which also
+        ''' raises ErrorSaving.
         ''' </summary>
         Friend Function SaveByForm(ByVal Transactional As Boolean, ByVal TransactionKey As String, Optional ByVal FormSave As Boolean = True) As SaveByFormResults
             Dim results As SaveByFormResults
+
+            For Each parentBo As BusinessLayer In _DependendUponBOs
+                If parentBo.IsDirty Then
+                    results = parentBo.SaveByForm(Transactional, TransactionKey, FormSave)
+                    If results.SaveUndoResult <> SaveUndoResult.Saved Then
+                        Return results
+                    End If
+                End If
+            Next
 
             ResetPostPrePrimaryKeyValues()
             results = If(FormSave, _DataLayer.SaveByForm(_CurrentDataTable, Transactional, TransactionKey), _DataLayer.Save(_CurrentDataTable, Transactional, TransactionKey))
