@@ -58,6 +58,30 @@ Public Class FillNavigateTests
     End Sub
 
     <Fact>
+    Public Sub ChildrenFollowANewParentRowAndTheKeyItsSaveGives()
+        Dim Customers As CustomersBO = AllCustomers()
+        Dim Orders As New OrdersBO With {.ParentBusinessObject = Customers, .ParentRelationship = New BusinessParentRelationship With {
+            .ParentPrimaryKeyField = {"cust_pk"}, .ForeignKeyField = {"ord_cust_pk"}}}
+        Customers.ChildAutoFilterOption = AutoChildFilterOptions.RecordFocus
+        Orders.FillByParent()
+        Assert.Equal(2, Orders.Count)
+
+        ' The new customer's new order is the one shown.
+        Customers.NewRow()
+        Customers.cust_Name = "Dan"
+        Orders.NewRow()
+        Orders.ord_Item = "Mug"
+        Assert.Equal(1, Orders.Count)
+        Assert.Equal(-1, Orders.ord_cust_pk)
+
+        ' The saved customer's key reaches the order, which stays shown.
+        Assert.Equal(SaveUndoResult.Saved, Customers.Save())
+        Assert.Equal(1, Orders.Count)
+        Assert.Equal(4, Orders.ord_cust_pk)
+        Assert.Equal("Mug", Orders.ord_Item)
+    End Sub
+
+    <Fact>
     Public Sub NavigatesWithEventsAndCancelAndStaysOnTheLastRowPastIt()
         Dim Customers As CustomersBO = AllCustomers()
         Dim Asked As New List(Of BusinessNavigationDirection)

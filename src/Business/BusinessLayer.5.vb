@@ -396,6 +396,8 @@ Namespace Business
                 End With
             Next
 
+            'The children's views filtered on the pre-save values: filter them on the new ones.
+            FilterChildRecords()
         End Sub
 
         Private Sub PushDataToWebControl(ByVal ControlToBind As StrataFrame.UI.Web.IWebBusinessBindable, ByVal Binding As StrataFrame.UI.Web.IWebBinding)

@@ -273,6 +273,8 @@ Namespace Business
                     End If
                 Next
                 _CurrentRowIndex = myRowIndex
+                'The children follow the new current row.
+                FilterChildRecords()
 
                 'Set default values.
                 OnSetDefaultValues()
