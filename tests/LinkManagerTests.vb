@@ -114,6 +114,19 @@ Public Class LinkManagerTests
     End Sub
 
     <Fact>
+    Public Sub FilteringStudentsShowsTheEnrolmentsAndCoursesOfTheStudentNowCurrent()
+        Link(1, 2, 3)
+        Links.FilterLinkOnTable1Filter = LinkManagerFilterTypeOptions.CurrentRecord
+        Links.FilterTable2OnLinkFilter = LinkManagerFilterTypeOptions.All
+        Assert.True(Students.NavigateToPrimaryKey(2))
+        ' Bob moves from the second row to the first; Cid takes the second.
+        Students.Filter = "stu_pk >= 2"
+        Assert.Equal(2, Students("stu_pk"))
+        Assert.Equal("3", Keys(Enrolments, "enr_pk"))
+        Assert.Equal("2", Keys(Courses, "crs_pk"))
+    End Sub
+
+    <Fact>
     Public Sub CreatesTheMissingLinkRowsOnceEach()
         Link(1, 2, 3)
         Assert.True(Students.NavigateToPrimaryKey(2))

@@ -785,11 +785,10 @@ Partial Public Class BusinessLayer
                     FilterChildRecords()
                 End If
 
-                OnFilterChanged(System.EventArgs.Empty)
-                ' Navigation comes after the FilterChanged event, so handlers still see the old
-                ' position. The current row then moves to the first row of the newly filtered
-                ' view.
+                ' The current row moves to the first row of the newly filtered view before the
+                ' FilterChanged event, so handlers see the new position.
                 Me.Navigate(BusinessNavigationDirection.First)
+                OnFilterChanged(System.EventArgs.Empty)
             End If
         End Set
     End Property
