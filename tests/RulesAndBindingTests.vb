@@ -484,6 +484,27 @@ Public Class BusinessBindingTests
     End Sub
 
     <Fact>
+    Public Sub BindingSourcePositionAndTheCurrentRowFollowEachOther()
+        Fixtures.CreateTables()
+        RunOnStaThread(
+            Sub()
+                Using form As New Form(), source As New CustomersBindingSource()
+                    Dim grid As New DataGridView With {.AllowUserToAddRows = False, .DataSource = source}
+                    form.Controls.Add(grid)
+                    form.Show()
+                    source.SourceBO.FillByPrimaryKey(1, 2, 3)
+                    source.Position = 1
+                    Assert.Equal("Bob", source.SourceBO.cust_Name)
+
+                    source.SourceBO.Navigate(BusinessNavigationDirection.Last)
+                    Assert.Equal(2, source.Position)
+                    Assert.Equal(2, grid.CurrentCell.RowIndex)
+                    form.Close()
+                End Using
+            End Sub, TimeSpan.FromSeconds(60), "The form code did not finish.")
+    End Sub
+
+    <Fact>
     Public Sub RequiredFieldLeftEmptyIsReportedAndNotSaved()
         Fixtures.CreateTables()
         RunOnStaThread(

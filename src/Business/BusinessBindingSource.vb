@@ -17,8 +17,10 @@ Namespace Business
 			End Get
 			Set(ByVal value As BusinessLayer)
 				If _BusinessObject IsNot Nothing Then RemoveHandler _BusinessObject.CurrentDataTableRefilled, AddressOf ShowRows
+				If _BusinessObject IsNot Nothing Then RemoveHandler _BusinessObject.Navigated, AddressOf FollowBusinessObject
 				_BusinessObject = value
 				If value IsNot Nothing Then AddHandler value.CurrentDataTableRefilled, AddressOf ShowRows
+				If value IsNot Nothing Then AddHandler value.Navigated, AddressOf FollowBusinessObject
 				ShowRows()
 			End Set
 		End Property
@@ -26,6 +28,22 @@ Namespace Business
 
 		Private Sub ShowRows()
 			DataSource = If(_BusinessObject Is Nothing, Nothing, _BusinessObject.CurrentView)
+		End Sub
+
+		''' <summary>
+		''' Moves Position to the business object's current row after it navigates.
+		''' </summary>
+		Private Sub FollowBusinessObject(ByVal e As NavigatedEventArgs)
+			Position = e.CurrentRowIndex
+		End Sub
+
+		''' <summary>
+		''' Navigates the business object to the row Position moved to; nothing is done when it is
+		''' already there, so the Position set by FollowBusinessObject goes no further.
+		''' </summary>
+		Protected Overrides Sub OnPositionChanged(ByVal e As EventArgs)
+			MyBase.OnPositionChanged(e)
+			If _BusinessObject IsNot Nothing AndAlso Position <> _BusinessObject.CurrentRowIndex Then _BusinessObject.Navigate(BusinessNavigationDirection.AbsolutePosition, Position)
 		End Sub
 
 	End Class
