@@ -345,6 +345,28 @@ Public Class BaseFormTests
     End Sub
 
     <Fact>
+    Public Sub CentredFormMadeBiggerReopensWhereItWasClosed()
+        Dim Key As String = "Software\VelmeNexStrataFrameTests\" & Guid.NewGuid().ToString("N")
+        Try
+            Run(Sub()
+                    Dim Setup As Action(Of CustomerForm) = Sub(f)
+                                                               f.RegistryRepositoryKey = Key
+                                                               f.StartPosition = FormStartPosition.CenterScreen
+                                                           End Sub
+                    Dim Form As CustomerForm = Open(Setup)
+                    Dim Closed As Point = Form.Location
+                    Form.Size = New Size(700, 600)
+                    Form.Close()
+
+                    Form = Open(Setup)
+                    Assert.Equal(Closed, Form.Location)
+                End Sub)
+        Finally
+            Microsoft.Win32.Registry.CurrentUser.DeleteSubKeyTree(Key, False)
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub ChildFormRelaysCollisionsRefreshesShowsKeyedMessagesAndThePrimaryObjectsAlert()
         Dim Shown As List(Of String) = Run(
             Sub()

@@ -1301,7 +1301,7 @@ Partial Public Class BaseForm
 
         If _RememberFormLocation Then
             ' A saved location is kept where it is: Mono applies a centring StartPosition after OnLoad.
-            If X <> Me.Location.X OrElse Y <> Me.Location.Y Then Me.StartPosition = FormStartPosition.Manual
+            If _RegistryStore.ReadInt32(FORM_X_VALUE_NAME, Integer.MinValue) <> Integer.MinValue Then Me.StartPosition = FormStartPosition.Manual
             Me.Location = New System.Drawing.Point(X, Y)
         Else
             ' Centring is applied again because the size may just have been restored from the
