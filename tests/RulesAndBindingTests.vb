@@ -420,6 +420,30 @@ Public Class BusinessBindingTests
     End Sub
 
     <Fact>
+    Public Sub RecordsOnlyLookedAtThroughBoundControlsStayUnchanged()
+        Fixtures.CreateTables()
+        RunOnStaThread(
+            Sub()
+                Using form As New BaseForm With {.AutoShowSaveChangesMessage = False}, bo As New CheckedCustomersBO()
+                    Dim boxes As BoundTextBox() = {New BoundTextBox With {.BindingField = "cust_Name"}, New BoundTextBox With {.BindingField = "cust_City"}}
+                    form.Controls.AddRange(boxes)
+                    bo.ParentContainer = form
+                    form.PrimaryBusinessObject = bo
+                    For Each box As BoundTextBox In boxes
+                        box.BusinessObject = bo
+                    Next
+                    bo.FillByPrimaryKey(1, 2, 3)
+                    form.Show()
+
+                    form.NavigateNext()
+                    form.NavigateNext()
+                    Assert.False(bo.IsDirty)
+                    form.Close()
+                End Using
+            End Sub, TimeSpan.FromSeconds(60), "The form code did not finish.")
+    End Sub
+
+    <Fact>
     Public Sub FieldSecurityBlocksHidesOrLocksTheFieldsOfItsKeys()
         Fixtures.CreateTables()
         Dim previousUser As SecurityUser = SecurityBasics.CurrentUser

@@ -36,7 +36,7 @@ Namespace Business
         End Function
 
         Public Overrides Sub SetValue(ByVal component As Object, ByVal value As Object)
-            _PropertyInfo.SetValue(component, value, Nothing)
+            If Not Object.Equals(Me.GetValue(component), value) Then _PropertyInfo.SetValue(component, value, Nothing)
         End Sub
     End Class
 End Namespace

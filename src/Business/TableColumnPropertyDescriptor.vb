@@ -27,7 +27,7 @@ Namespace Business
         End Function
 
         Public Overrides Sub SetValue(ByVal component As Object, ByVal value As Object)
-            DirectCast(component, BusinessLayer).CurrentRow(Name) = If(value, DBNull.Value)
+            If Not Object.Equals(Me.GetValue(component), If(value, DBNull.Value)) Then DirectCast(component, BusinessLayer).CurrentRow(Name) = If(value, DBNull.Value)
         End Sub
     End Class
 End Namespace
