@@ -273,6 +273,21 @@ Public Class BaseFormTests
     End Sub
 
     <Fact>
+    Public Sub AFailedSaveShowsTheDatabasesMessageOnce()
+        StandIn.Run("CREATE UNIQUE INDEX cust_Name_Unique ON Customers (cust_Name)")
+        Dim Cause As String = Nothing
+        Dim Shown As List(Of String) = Run(
+            Sub()
+                Dim Form As CustomerForm = Open()
+                Form.Add()
+                Form.Customers.cust_Name = "Ann"
+                AddHandler Form.ErrorSaving, Sub(e) Cause = e.ResultsByBusinessObject(Form.Customers).SaveUndoException.Message
+                Assert.Equal(SaveUndoResult.NotComplete, Form.Save())
+            End Sub, "OK")
+        Assert.Equal(1, Text.RegularExpressions.Regex.Matches(Shown.Single(), Text.RegularExpressions.Regex.Escape(Cause)).Count)
+    End Sub
+
+    <Fact>
     Public Sub DeleteAsksFirstWithTheLocalizedTitleAndNoKeepsTheRowYesDeletesIt()
         Localization.Texts("BaseFormTests_DeleteTitle") = "Kunde löschen?"
         Try
