@@ -213,6 +213,18 @@ Public Class DataSourceTests
     End Sub
 
     <Fact>
+    Public Sub NonQueryDeleteRemovesTheRowsItsWhereStatementsName()
+        CreateTables()
+        Dim Info As New QueryInformation With {.QueryType = QueryTypeOptions.Delete, .TableSchema = "dbo", .TableName = "Customers", .PrimaryKeyFields = {"cust_pk"}}
+        Info.WhereStatements.Add(New WhereStatement({"cust_pk"}, New ArrayList({1, 3}), WhereStatementTypeOptions.In))
+
+        Using Customers As New CustomersBO()
+            Assert.Equal(2, DataLayer.Create(Customers).ExecuteNonQuery(Info))
+        End Using
+        Assert.Equal("Bob", Run("SELECT GROUP_CONCAT([cust_Name]) FROM [dbo].[Customers]"))
+    End Sub
+
+    <Fact>
     Public Sub UnknownDataSourceKeyAndReplacedSource()
         Assert.Throws(Of DataLayerException)(Function() DataBasics.DataSources("not registered"))
 

@@ -263,9 +263,10 @@ Namespace Data
 #Region " Building commands "
 
         ''' <summary>
-        ''' Builds the command of a QueryInformation, without a connection. A select takes its
-        ''' WhereStatements' values. The parameters of an insert, update or delete name their field in
-        ''' SourceColumn and the row version to read in SourceVersion: the current values to write, the
+        ''' Builds the command of a QueryInformation, without a connection. A select, and a delete
+        ''' that has WhereStatements (instead of its key), takes its WhereStatements' values. The
+        ''' parameters of an insert, update or delete name their field in SourceColumn and the row
+        ''' version to read in SourceVersion: the current values to write, the
         ''' original key and field values to find the row by, and the current row version (NULL skips
         ''' the check) for an update. With UseStoredProcedure they are named prefix + field (+ "_ORG" for
         ''' the original values of an update), the server's values come back through Output parameters
@@ -315,9 +316,9 @@ Namespace Data
                     End If
 
                 Case QueryTypeOptions.Delete
-                    Dim Where As String = KeyAndConcurrencyClause(Command, QueryInfo)
+                    Dim Where As String = If(QueryInfo.WhereStatements.Count > 0, WhereClause(Command, QueryInfo), " WHERE " & KeyAndConcurrencyClause(Command, QueryInfo))
                     If Command.CommandType = CommandType.Text Then
-                        Command.CommandText = "DELETE FROM " & Table & " WHERE " & Where
+                        Command.CommandText = "DELETE FROM " & Table & Where
                     End If
             End Select
 
@@ -363,8 +364,8 @@ Namespace Data
         End Function
 
         ''' <summary>
-        ''' Returns " WHERE ..." for the select's WhereStatements, or "" when it has none. Each statement
-        ''' matches one of its value tuples; one without values matches no row.
+        ''' Returns " WHERE ..." for the WhereStatements of a select or delete, or "" when it has none.
+        ''' Each statement matches one of its value tuples; one without values matches no row.
         ''' </summary>
         Private Function WhereClause(ByVal Command As DbCommand, ByVal QueryInfo As QueryInformation) As String
             If QueryInfo.WhereStatements.Count = 0 Then

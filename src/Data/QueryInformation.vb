@@ -63,7 +63,7 @@ Namespace Data
         ''' <summary>Gets or sets the key of the transaction the statement runs in.</summary>
         Public Property TransactionKey As String = ""
 
-        ''' <summary>Gets the WHERE conditions of a select; all of them must hold.</summary>
+        ''' <summary>Gets the WHERE conditions of a select, or of a delete instead of its key; all of them must hold.</summary>
         Public ReadOnly Property WhereStatements As New List(Of WhereStatement)
 
     End Class

@@ -10,7 +10,7 @@ Namespace Data
         Insert
         ''' <summary>Update one row.</summary>
         Update
-        ''' <summary>Delete one row.</summary>
+        ''' <summary>Delete one row, or the rows its WhereStatements name.</summary>
         Delete
     End Enum
 
