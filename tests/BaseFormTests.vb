@@ -300,7 +300,7 @@ Public Class BaseFormTests
                 Dim Form As CustomerForm = Open()
                 Form.Add()
                 Form.Customers.cust_Name = "Ann"
-                AddHandler Form.ErrorSaving, Sub(e) Cause = e.ResultsByBusinessObject(Form.Customers).SaveUndoException.Message
+                AddHandler Form.ErrorSaving, Sub(e) Cause = e.ResultsByBusinessObject(Form.Customers).SaveUndoException.GetBaseException().Message
                 Assert.Equal(SaveUndoResult.NotComplete, Form.Save())
             End Sub, "OK")
         Assert.Equal(1, Text.RegularExpressions.Regex.Matches(Shown.Single(), Text.RegularExpressions.Regex.Escape(Cause)).Count)

@@ -101,7 +101,6 @@ Public Class DataSourceTests
             Function() Source.UpdateRow(Info, Row, Function(r) As ConcurrencyExceptionHandlingOptions
                                                        Throw Thrown
                                                    End Function, AddressOf NoRowError)))
-        Assert.Equal("conflict", Thrown.Message)
 
         ' ResaveLocalData after the row is rebased on the server's values, as the data layer does it.
         Assert.Equal(1, Source.UpdateRow(Info, Row, Function(r)

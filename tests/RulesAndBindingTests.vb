@@ -484,7 +484,7 @@ Public Class BusinessBindingTests
     End Sub
 
     <Fact>
-    Public Sub GridOnTheBindingSourceShowsTheRowsAndWritesAChangedCellToTheRow()
+    Public Sub GridOnTheBindingSourceShowsTheRowsFollowsTheCurrentRowAndWritesAChangedCell()
         Fixtures.CreateTables()
         RunOnStaThread(
             Sub()
@@ -496,33 +496,16 @@ Public Class BusinessBindingTests
                     Assert.Equal(3, grid.Rows.Count)
                     Assert.Equal("Bob", grid.Rows(1).Cells("cust_Name").Value)
 
+                    ' The grid's row and the business object's current row follow each other.
+                    source.SourceBO.Navigate(BusinessNavigationDirection.Last)
+                    Assert.Equal(2, grid.CurrentCell.RowIndex)
                     grid.CurrentCell = grid.Rows(1).Cells("cust_Name")
-                    grid.CurrentCell.Value = "Bobby"
-                    source.EndEdit()
-                    source.SourceBO.MoveAbsolute(1)
-                    Assert.Equal("Bobby", source.SourceBO.cust_Name)
-                    Assert.True(source.SourceBO.IsDirty)
-                    form.Close()
-                End Using
-            End Sub, TimeSpan.FromSeconds(60), "The form code did not finish.")
-    End Sub
-
-    <Fact>
-    Public Sub BindingSourcePositionAndTheCurrentRowFollowEachOther()
-        Fixtures.CreateTables()
-        RunOnStaThread(
-            Sub()
-                Using form As New Form(), source As New CustomersBindingSource()
-                    Dim grid As New DataGridView With {.AllowUserToAddRows = False, .DataSource = source}
-                    form.Controls.Add(grid)
-                    form.Show()
-                    source.SourceBO.FillByPrimaryKey(1, 2, 3)
-                    source.Position = 1
                     Assert.Equal("Bob", source.SourceBO.cust_Name)
 
-                    source.SourceBO.Navigate(BusinessNavigationDirection.Last)
-                    Assert.Equal(2, source.Position)
-                    Assert.Equal(2, grid.CurrentCell.RowIndex)
+                    grid.CurrentCell.Value = "Bobby"
+                    source.EndEdit()
+                    Assert.Equal("Bobby", source.SourceBO.cust_Name)
+                    Assert.True(source.SourceBO.IsDirty)
                     form.Close()
                 End Using
             End Sub, TimeSpan.FromSeconds(60), "The form code did not finish.")

@@ -100,8 +100,8 @@ Namespace Data
         Public ReadOnly Property Errors As DataLayerSaveErrorCollection
 
         ''' <summary>
-        ''' Creates the exception from a copy of the given errors. Its message and inner exception are
-        ''' those of the first error.
+        ''' Creates the exception from a copy of the given errors. Its inner exception is that of the
+        ''' first error, which holds the database's message.
         ''' </summary>
         Public Shared Function CreateNew(ByVal Errors As DataLayerSaveErrorCollection) As DataLayerSavingException
             Dim Copy As New DataLayerSaveErrorCollection()
@@ -109,10 +109,7 @@ Namespace Data
                 Copy.Add(SaveError)
             Next
 
-            If Copy.Count = 0 Then
-                Return New DataLayerSavingException("The data could not be saved.", Nothing, Copy)
-            End If
-            Return New DataLayerSavingException(Copy(0).Exception.Message, Copy(0).Exception, Copy)
+            Return New DataLayerSavingException("The data could not be saved.", If(Copy.Count = 0, Nothing, Copy(0).Exception), Copy)
         End Function
 
     End Class

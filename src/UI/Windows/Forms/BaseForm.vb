@@ -2181,8 +2181,7 @@ Partial Public Class BaseForm
 
     ''' <summary>
     ''' Only objects whose result is NotComplete are listed. Each gets its exception message and
-    ''' then every inner exception message, outermost first, each on its own tab-indented line; a
-    ''' message its inner exception repeats is given once.
+    ''' then every inner exception message, outermost first, each on its own tab-indented line.
     ''' </summary>
     Private Sub BaseForm_ErrorSaving(ByVal e As ErrorSavingByFormEventArgs) Handles Me.ErrorSaving
         Dim KeyBO As BusinessLayer
@@ -2203,7 +2202,8 @@ Partial Public Class BaseForm
                     SB.AppendLine(":")
                     CurrentException = SaveResult.SaveUndoException
                     Do While Not CurrentException Is Nothing
-                        If CurrentException.InnerException Is Nothing OrElse CurrentException.Message <> CurrentException.InnerException.Message Then SB.Append(ControlChars.Tab).AppendLine(CurrentException.Message)
+                        SB.Append(ControlChars.Tab)
+                        SB.AppendLine(CurrentException.Message)
                         CurrentException = CurrentException.InnerException
                     Loop
 
