@@ -420,7 +420,7 @@ Public Class BusinessBindingTests
     End Sub
 
     <Fact>
-    Public Sub RecordsOnlyLookedAtThroughBoundControlsStayUnchanged()
+    Public Sub RecordsOnlyLookedAtOrUndoneThroughBoundControlsStayUnchanged()
         Fixtures.CreateTables()
         RunOnStaThread(
             Sub()
@@ -437,6 +437,13 @@ Public Class BusinessBindingTests
 
                     form.NavigateNext()
                     form.NavigateNext()
+                    Assert.False(bo.IsDirty)
+
+                    ' A typed change makes it dirty; an undo of it leaves the record unchanged again.
+                    form.Edit()
+                    boxes(0).Text = "Cy"
+                    Assert.True(bo.IsDirty)
+                    form.Undo()
                     Assert.False(bo.IsDirty)
                     form.Close()
                 End Using
