@@ -277,6 +277,10 @@ Public Class BusinessRulesTests
             Assert.Equal(0, own.CurrentRowIndex)
             second.cust_City = "Lima"
             Assert.Equal("Lima", first.cust_City)
+
+            own.SharedDataTableKey = Nothing
+            Assert.Equal(0, own.Count)
+            Assert.Equal(3, first.Count)
         End Using
     End Sub
 

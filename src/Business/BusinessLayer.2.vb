@@ -312,10 +312,9 @@ Namespace Business
             End Get
 
             Set(ByVal value As DataTable)
-                ' Passing True stores the table without calling ChangeDataTable, so assigning
-                ' through this parameterless property leaves the shared tables collection
-                ' untouched.
-                _CurrentDataTable(True) = value
+                ' Passing False calls ChangeDataTable, so assigning through this parameterless
+                ' property hands the new table to the shared tables collection.
+                _CurrentDataTable(False) = value
 
             End Set
         End Property
@@ -770,6 +769,8 @@ Namespace Business
 
             End Get
             Set(ByVal value As String)
+                ' Nothing clears sharing the same as an empty string.
+                If value Is Nothing Then value = String.Empty
                 ' The comparison is against the effective key, which includes the internal key, so
                 ' assigning the internal key that is already in use changes nothing.
                 If Not _SharedDataTableKey.Equals(value) Then

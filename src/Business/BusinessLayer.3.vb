@@ -41,14 +41,13 @@ Partial Public Class BusinessLayer
             Return _DataSourceKey
         End Get
         Set(ByVal value As String)
-            _DataSourceKey = value
-
-            ' The new key is stored before this check, so it stays in place even when the
-            ' exception is thrown. The check runs only once the object is loaded, so any value is
-            ' accepted during designer initialization.
+            ' The new key is stored only after this check, so an unknown key leaves the old one in
+            ' place. The check runs only once the object is loaded, so any value is accepted
+            ' during designer initialization.
             If _Loaded AndAlso Not VelmeNex.StrataFrame.Data.DataLayer.DataSources.ContainsKey(value) Then
                 Throw New BusinessLayerException("The specified data source [" & value & "] could not be located in the DataBasics.DataSources collection.")
             End If
+            _DataSourceKey = value
 
             ' Any failure while resetting the data source is swallowed, including the case where
             ' _DataLayer has not been created yet.
@@ -774,9 +773,9 @@ Partial Public Class BusinessLayer
             Return _CurrentDataTable.DefaultView.RowFilter
         End Get
         Set(ByVal Value As String)
-            ' The comparison ignores case, so a filter that differs only in letter case is not
-            ' applied again, and no event or navigation happens.
-            If Value.Equals(_CurrentDataTable.DefaultView.RowFilter, StringComparison.OrdinalIgnoreCase) = False Then
+            ' The comparison ignores case only when the table does, so there a filter that differs
+            ' only in letter case is not applied again, and no event or navigation happens.
+            If Value.Equals(_CurrentDataTable.DefaultView.RowFilter, If(_CurrentDataTable.CaseSensitive, StringComparison.Ordinal, StringComparison.OrdinalIgnoreCase)) = False Then
                 _CurrentDataTable.DefaultView.RowFilter = Value
                 ' Children are re-filtered here only under OnCurrentRowChanged. Under the other
                 ' options a filter change leaves the child business objects untouched.
