@@ -141,7 +141,7 @@ Partial Public Class BusinessLayer
     ''' </summary>
     Private Function GetBlobLengthFromDatabase(ByVal fieldName As String, ByVal pk As PrimaryKeyValue) As Integer
         'Create scalar command
-        Dim oCommand As SqlCommand = CreateBlobSelect(String.Concat("LEN([", Replace(fieldName, "]", "]]"), "])"), pk)
+        Dim oCommand As SqlCommand = CreateBlobSelect(String.Concat("DATALENGTH([", Replace(fieldName, "]", "]]"), "])"), pk)
 
         'Execute query.
         Dim oResult As Object = ExecuteScalar(oCommand)

@@ -43,7 +43,7 @@ Namespace Data
         Private _IsAvailable As Boolean = True
 
         ''' <summary>
-        ''' Gets whether the business objects' BLOB statements (T-SQL LEN, SUBSTRING and .WRITE) can run
+        ''' Gets whether the business objects' BLOB statements (T-SQL DATALENGTH, SUBSTRING and .WRITE) can run
         ''' here: only on SQL Server, through Microsoft.Data.SqlClient.
         ''' </summary>
         Public ReadOnly Property SupportsIncrementalBlobRetrieval As Boolean
