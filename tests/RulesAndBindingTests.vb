@@ -118,6 +118,35 @@ Public Class BoundTextBox
 End Class
 
 ''' <summary>
+''' A combo box bound to a business object's field by its SelectedValue, its items from a table.
+''' </summary>
+Public Class BoundComboBox
+    Inherits ComboBox
+    Implements IBusinessBindable
+
+    Private _BusinessObject As BusinessLayerBase
+
+    Public Property BindingField As String = "" Implements IBusinessBindable.BindingField
+    Public Property BindingProperty As String = "SelectedValue" Implements IBusinessBindable.BindingProperty
+    Public Property BindingFormat As String = "" Implements IBusinessBindable.BindingFormat
+    Public Property BindingEditable As Boolean = True Implements IBusinessBindable.BindingEditable
+    Public Property IgnoreManageUIReadOnlyState As Boolean Implements IBusinessBindable.IgnoreManageUIReadOnlyState
+    Public Property DataSourceUpdateMode As DataSourceUpdateMode = DataSourceUpdateMode.OnPropertyChanged Implements IBusinessBindable.DataSourceUpdateMode
+    Public Property ControlSourceUpdateMode As ControlUpdateMode = ControlUpdateMode.OnPropertyChanged Implements IBusinessBindable.ControlSourceUpdateMode
+
+    Public Property BusinessObject As BusinessLayerBase Implements IBusinessBindable.BusinessObject
+        Get
+            Return _BusinessObject
+        End Get
+        Set(ByVal value As BusinessLayerBase)
+            value.AddToListOfBoundControls(Me)
+            _BusinessObject = value
+        End Set
+    End Property
+
+End Class
+
+''' <summary>
 ''' The binding source a designer adds for CustomersBO.
 ''' </summary>
 Public Class CustomersBindingSource
@@ -406,6 +435,17 @@ Public Class BusinessBindingTests
 
                     bo.Navigate(BusinessNavigationDirection.Next)
                     Assert.Equal("Bob", nameBox.Text)
+
+                    ' Moved on a worker thread with the form as sync object, the box follows too.
+                    bo.SynchronizingObject = form
+                    Dim mover As New Thread(Sub() bo.MoveAbsolute(0))
+                    mover.Start()
+                    Do While Not mover.Join(10)
+                        Application.DoEvents()
+                    Loop
+                    Assert.Equal("Ann", nameBox.Text)
+                    bo.MoveAbsolute(1)
+                    Assert.Equal("Bob", nameBox.Text)
                     bo.Edit(False)
                     Assert.False(nameBox.ReadOnly)
                     nameBox.Text = "Bobby"
@@ -467,16 +507,26 @@ Public Class BusinessBindingTests
                         bo.Keys.Add("cust_pk", "Cust.Pk")
                         Dim boxes As BoundTextBox() = bo.Keys.Keys.Select(Function(f) New BoundTextBox With {.BindingField = f}).ToArray()
                         form.Controls.AddRange(boxes)
+                        ' A combo on the denied field shows the default of its ValueMember column's type.
+                        Dim items As New DataTable()
+                        items.Columns.Add("code", GetType(Integer))
+                        items.Columns.Add("label", GetType(String))
+                        items.Rows.Add(0, "(none)")
+                        items.Rows.Add(5, "Ann")
+                        Dim combo As New BoundComboBox With {.BindingField = "cust_Name", .DataSource = items, .ValueMember = "code", .DisplayMember = "label"}
+                        form.Controls.Add(combo)
                         bo.ParentContainer = form
                         For Each box As BoundTextBox In boxes
                             box.BusinessObject = bo
                         Next
+                        combo.BusinessObject = bo
                         bo.FillByPrimaryKey(1)
                         form.Show()
                         bo.Edit(False)
 
                         Assert.Equal({"Hidden", "Oslo", "1"}, boxes.Select(Function(b) b.Text))
                         Assert.Equal({True, True, False}, boxes.Select(Function(b) b.ReadOnly))
+                        Assert.Equal(0, combo.SelectedValue)
 
                         nameInfo.DenyAction = DeniedActions.Asterisk
                         nameInfo.BlockedMessageOrKey = ""

@@ -587,8 +587,8 @@ Namespace Business
             Dim value As New ArrayList(ParentPrimaryKeys)
             Dim operand As WhereStatementTypeOptions
 
-            ' The WHERE operator depends on how many foreign key fields there are, not on how many
-            ' key values were collected.
+            ' Every WhereStatementTypeOptions value matches the same way: the values are read as one
+            ' tuple of the foreign key fields per parent row, so the children of every parent row load.
             If Me._ParentRelationship.ForeignKeyField.Length > 1 Then
                 operand = WhereStatementTypeOptions.IsInNumericList
             Else

@@ -819,10 +819,9 @@ Namespace Business
 
                     'check the type of the value column
                     If CType(ControlToRefresh, ComboBox).DataSource.GetType Is GetType(DataTable) Then
-                        ' For a DataTable source the type of its value column is used, so the
-                        ' default matches the values the combo holds; the table needs a column
-                        ' named value.
-                        propType = CType(CType(ControlToRefresh, ComboBox).DataSource, DataTable).Columns.Item("value").DataType
+                        ' For a DataTable source the type of its ValueMember column is used, so
+                        ' the default matches the values the combo holds.
+                        propType = CType(CType(ControlToRefresh, ComboBox).DataSource, DataTable).Columns.Item(CType(ControlToRefresh, ComboBox).ValueMember).DataType
                     End If
 
                 End If

@@ -335,9 +335,10 @@ Namespace Business
         End If
       End RemoveHandler
       RaiseEvent(ByVal sender As Object, ByVal e As EventArgs)
-        ' The cross-thread branch passes only the handlers to the sync object's thread and makes
-        ' no refresh call of its own.
+        ' Off the owning thread, the refresh and then the handlers are sent through InvokeHelper,
+        ' so bound controls are touched only on the sync object's thread.
         If _SyncObject IsNot Nothing AndAlso _SyncObject.InvokeRequired Then
+          InvokeHelper.Invoke(_SyncObject, New NoDataDelegate(AddressOf RefreshBoundControls), Nothing)
           If _Handler_CurrentRowIndexMoved IsNot Nothing Then
             InvokeHelper.Invoke(_SyncObject, _Handler_CurrentRowIndexMoved, New Object() {sender, e})
           End If
