@@ -42,6 +42,57 @@ Public Class SaveTests
         End Function
     End Class
 
+    ''' <summary>
+    ''' Customers keyed by a GUID that the server assigns.
+    ''' </summary>
+    Private Class GuidCustomersBO
+        Inherits CustomersBO
+
+        Public Overrides ReadOnly Property FieldDbTypes As Dictionary(Of String, DbType)
+            Get
+                Return New Dictionary(Of String, DbType) From {{"cust_pk", DbType.Guid}, {"cust_Name", DbType.String}, {"cust_City", DbType.String}}
+            End Get
+        End Property
+
+        Protected Overrides Function CreateTableSchema() As DataColumn()
+            Return New DataColumn() {New DataColumn("cust_pk", GetType(Guid)), New DataColumn("cust_Name", GetType(String)),
+                                     New DataColumn("cust_City", GetType(String))}
+        End Function
+    End Class
+
+    ''' <summary>
+    ''' Customers whose field list, when the save's workers read it, holds the first worker at its
+    ''' first column until the second worker has reached its second column, and the second there
+    ''' until the first has moved on: the two workers match their columns at the same time.
+    ''' </summary>
+    Private Class InterleavedCustomersBO
+        Inherits CustomersBO
+
+        Public Saver As Threading.Thread
+        Private _First As Threading.Thread
+        Private ReadOnly _Reads As New Threading.ThreadLocal(Of Integer)
+        Private ReadOnly _SecondMoved As New Threading.ManualResetEventSlim()
+        Private ReadOnly _FirstMoved As New Threading.ManualResetEventSlim()
+
+        Public Overrides ReadOnly Property AllFieldsList As List(Of String)
+            Get
+                If Saver IsNot Nothing AndAlso Threading.Thread.CurrentThread IsNot Saver Then
+                    _Reads.Value += 1
+                    SyncLock _Reads
+                        If _First Is Nothing Then _First = Threading.Thread.CurrentThread
+                    End SyncLock
+                    If Threading.Thread.CurrentThread Is _First Then
+                        If _Reads.Value = 1 Then _SecondMoved.Wait(5000) Else _FirstMoved.Set()
+                    ElseIf _Reads.Value = 2 Then
+                        _SecondMoved.Set()
+                        _FirstMoved.Wait(5000)
+                    End If
+                End If
+                Return MyBase.AllFieldsList
+            End Get
+        End Property
+    End Class
+
     Private Shared Function Fill(Of T As {BusinessLayer, New})(ByVal ParamArray Keys() As Integer) As T
         Dim bo As New T()
         bo.FillByPrimaryKey(Keys)
@@ -216,6 +267,37 @@ Public Class SaveTests
         Assert.Equal(SaveUndoResult.Saved, orders.Save())
         Assert.Equal(4, orders.ord_cust_pk)
         Assert.Equal("4", Db("SELECT ord_cust_pk FROM Orders WHERE ord_Item = 'Mug'"))
+    End Sub
+
+    <Fact>
+    Public Sub ARowWithAServerAssignedGuidKeyIsUpdated()
+        Fixtures.CreateTables()
+        StandIn.Run("DROP TABLE Orders", "ALTER TABLE Customers MODIFY cust_pk INT NOT NULL", "ALTER TABLE Customers DROP PRIMARY KEY",
+                    "ALTER TABLE Customers MODIFY cust_pk CHAR(36) NOT NULL", "UPDATE Customers SET cust_pk = UUID()",
+                    "ALTER TABLE Customers ADD PRIMARY KEY (cust_pk)")
+        Dim key As Guid = Guid.Parse(Db("SELECT cust_pk FROM Customers WHERE cust_Name = 'Ann'"))
+        Dim bo As New GuidCustomersBO()
+        bo.FillByPrimaryKey(key)
+        bo.cust_City = "Paris"
+
+        Assert.Equal(SaveUndoResult.Saved, bo.Save())
+        Assert.Equal("Paris", Db("SELECT cust_City FROM Customers WHERE cust_Name = 'Ann'"))
+    End Sub
+
+    <Fact>
+    Public Sub SeveralWorkersSaveTheRowsTogether()
+        Fixtures.CreateTables()
+        Dim bo As New InterleavedCustomersBO With {.DataAccessLayerThreads = 2}
+        bo.FillByPrimaryKey(1, 2)
+        bo.MoveLast()
+        bo.cust_City = "Paris"
+        bo.MoveFirst()
+        bo.cust_City = "Lima"
+
+        bo.Saver = Threading.Thread.CurrentThread
+        Assert.Equal(SaveUndoResult.Saved, bo.Save())
+        Assert.Equal("Lima", Db("SELECT cust_City FROM Customers WHERE cust_pk = 1"))
+        Assert.Equal("Paris", Db("SELECT cust_City FROM Customers WHERE cust_pk = 2"))
     End Sub
 
 #End Region

@@ -18,9 +18,10 @@ Public Class DataLayer : Implements IDisposable
     Private _BusinessObject As BusinessLayer
     ''' <summary>
     ''' Holds the column name that EqualsNameCaseInsensitive compares against. It must be assigned
-    ''' immediately before each AllFieldsList.Find call.
+    ''' immediately before each AllFieldsList.Find call. Each thread has its own, because the save's
+    ''' workers build their statements at the same time.
     ''' </summary>
-    Private _FindName As String
+    <ThreadStatic()> Private Shared _FindName As String
     ''' <summary>
     ''' Set by NotificationReceived for any notification other than Invalid, and cleared after a
     ''' completed save.
@@ -571,7 +572,7 @@ Public Class DataLayer : Implements IDisposable
                 Case DbType.Int16, DbType.Int32, DbType.Int64, DbType.Byte, _
                      DbType.Decimal, DbType.Double, DbType.SByte, _
                      DbType.Single, DbType.UInt16, DbType.UInt32, DbType.UInt64, _
-                     DbType.VarNumeric
+                     DbType.VarNumeric, DbType.Guid
                     'Do nothing
                 Case Else
                     Throw New Exception("Cannot create UPDATE command because PrimaryKeyIsAutoIncremented = True and the " & _
@@ -1403,6 +1404,8 @@ Public Class DataLayer : Implements IDisposable
         Dim Param As DbParameter
         Dim PkIndex As Integer = 0
 
+        ' The command is disposed however the delete ends.
+        Try
         'Set the current values on the pk fields.
         For Each Param In Command.Parameters
             If Param.Direction = ParameterDirection.Input OrElse Param.Direction = ParameterDirection.InputOutput Then
@@ -1432,7 +1435,9 @@ Public Class DataLayer : Implements IDisposable
             Next
         End If
 
+        Finally
         Command.Dispose()
+        End Try
 
         Return AffectedRows
     End Function
