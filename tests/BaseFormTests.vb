@@ -258,6 +258,21 @@ Public Class BaseFormTests
                 Form = Open()
                 Form.Close()
                 Assert.True(Form.IsDisposed)
+
+                ' A failure while closing keeps the form open and reaches the program's handler.
+                Form = Open(Sub(f)
+                                f.AutoShowSaveChangesMessage = False
+                                AddHandler f.UnsavedChangesExist, Sub(e) Throw New InvalidOperationException("No answer")
+                            End Sub)
+                Form.Edit()
+                Form.Customers.cust_Name = "Anne"
+                Dim Failure As Exception = Nothing
+                Dim Handler As New ThreadExceptionEventHandler(Sub(s, e) Failure = e.Exception)
+                AddHandler Application.ThreadException, Handler
+                Form.Close()
+                RemoveHandler Application.ThreadException, Handler
+                Assert.True(Form.Visible)
+                Assert.Equal("No answer", Failure?.Message)
             End Sub, "Cancel", "No", "Yes")
         Assert.Equal(3, Shown.Count)
         Assert.All(Shown, Sub(s) Assert.Equal("Save Changes?|Do you want to save changes?", s))
@@ -351,6 +366,13 @@ Public Class BaseFormTests
                                     AddHandler f.CheckSecurity, Sub(s, e) e.PermissionInfo = New PermissionInfo With {.Action = PermissionAction.Grant}
                                 End Sub)
                     Assert.True(Form.Visible)
+
+                    ' Denied to fail silently: no box.
+                    Form = Open(Sub(f)
+                                    f.ViewSecurityKey = "Customers.View"
+                                    AddHandler f.CheckSecurity, Sub(s, e) e.PermissionInfo = New PermissionInfo With {.Action = PermissionAction.Deny, .DenyAction = DeniedActions.FailSilently}
+                                End Sub)
+                    Assert.False(Form.Visible)
                 End Sub, "OK")
             Assert.Equal(New String() {"|" & SecurityBasics.DefaultBlockedMsg}, Shown.ToArray())
         Finally

@@ -3,9 +3,9 @@ Namespace Security
     ''' What happens when a permission is refused. Names that mean the same outcome share one value.
     ''' </summary>
     Public Enum DeniedActions
-        ''' <summary>The default blocked message is shown.</summary>
+        ''' <summary>No message is shown.</summary>
         FailSilently = 0
-        ''' <summary>The default blocked message is shown.</summary>
+        ''' <summary>No message is shown.</summary>
         FailWithLogging = 1
         ''' <summary>BlockedMessageOrKey is shown as text, or the default blocked message when it is empty.</summary>
         FailWithCustomMessage = 2

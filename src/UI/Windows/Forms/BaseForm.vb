@@ -382,13 +382,10 @@ Partial Public Class BaseForm
 
         If _AutoShowSecurityDenied Then
             ' Only Deny produces a message; any other non-Grant action shows nothing here.
-            ' FailSilently and FailWithLogging still show the default blocked text while
-            ' AutoShowSecurityDenied is on.
+            ' FailSilently and FailWithLogging show nothing either, as on the business object.
             Select Case e.PermissionInfo.Action
                 Case Security.PermissionAction.Deny
                     Select Case e.PermissionInfo.DenyAction
-                        Case Security.DeniedActions.FailSilently, Security.DeniedActions.FailWithLogging
-                            Messaging.MessageForm.ShowMessage(Security.SecurityBasics.DefaultBlockedMsg)
                         Case Security.DeniedActions.FailWithCustomMessage
                             ' An empty custom message or key falls back to the default blocked
                             ' text, so the user is never shown an empty box.
@@ -1591,6 +1588,9 @@ Partial Public Class BaseForm
                 SaveSizeAndLocation()
             End If
         Catch ex As Exception
+            ' The close is cancelled and the exception is passed on.
+            e.Cancel = True
+            Throw
         End Try
     End Sub
 
@@ -1647,6 +1647,7 @@ Partial Public Class BaseForm
                 MyBase.SetVisibleCore(value)
             End If
         Catch ex As Exception
+            Throw
         End Try
     End Sub
     Public Overridable Sub Add()
