@@ -386,6 +386,8 @@ Partial Public Class BaseForm
             Select Case e.PermissionInfo.Action
                 Case Security.PermissionAction.Deny
                     Select Case e.PermissionInfo.DenyAction
+                        Case Security.DeniedActions.FailSilently, Security.DeniedActions.FailWithLogging
+                            ' No message.
                         Case Security.DeniedActions.FailWithCustomMessage
                             ' An empty custom message or key falls back to the default blocked
                             ' text, so the user is never shown an empty box.
