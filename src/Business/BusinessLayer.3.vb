@@ -704,8 +704,7 @@ Partial Public Class BusinessLayer
             End If
             ' The index counts positions in DefaultView, which applies the filter, the sort and
             ' the row-state filter. It is not a position in the table's Rows collection.
-            Dim row = _CurrentDataTable.DefaultView(_CurrentRowIndex).Row
-            Return row
+            Return _CurrentDataTable.DefaultView(_CurrentRowIndex).Row
         End Get
     End Property
 
