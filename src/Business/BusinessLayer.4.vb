@@ -160,7 +160,6 @@ Namespace Business
         Private Function CheckRequiredFields() As Boolean
             Dim isValid As Boolean = True
             Dim currentRF As RequiredField
-            Dim currentBR As BrokenRule
             Dim markBroken As Boolean = False
 
             ' There is no early exit, so every failing field gets its own broken rule.
@@ -232,8 +231,7 @@ Namespace Business
 
                 If markBroken = True Then
                     ' The rule records the current row index, so only the current row is checked.
-                    currentBR = New BrokenRule(currentRF.FieldName, Me.ErrorProviderRequiredFieldDesc, Me._CurrentRowIndex)
-                    Me._BrokenRules.Add(currentBR)
+                    Me._BrokenRules.Add(New BrokenRule(currentRF.FieldName, Me.ErrorProviderRequiredFieldDesc, Me._CurrentRowIndex))
                 End If
             Next
 
