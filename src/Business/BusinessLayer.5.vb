@@ -187,7 +187,6 @@ Namespace Business
             Dim AllowNavigate As Boolean = True
 
             Dim NewSharedIndexPosition As Integer
-            Dim e As NavigatedEventArgs
             Dim SharedPosition As BusinessNavigatedPosition = BusinessNavigatedPosition.First
             Dim ne As NavigatingEventArgs = Nothing
 
@@ -340,8 +339,7 @@ Namespace Business
                 End If
 
                 'Raise the Navigated event for the parent data layer.
-                e = New NavigatedEventArgs(SharedPosition, _CurrentRowIndex, IsRefill)
-                OnNavigated(e)
+                OnNavigated(New NavigatedEventArgs(SharedPosition, _CurrentRowIndex, IsRefill))
             End If
 
             If ne Is Nothing OrElse ne.Cancel = True Then
