@@ -186,8 +186,8 @@ Namespace Business
 
             Dim AllowNavigate As Boolean = True
 
-            Dim NewSharedIndexPosition As Integer
-            Dim SharedPosition As BusinessNavigatedPosition = BusinessNavigatedPosition.First
+            Dim NewIndexPosition As Integer
+            Dim NewPosition As BusinessNavigatedPosition = BusinessNavigatedPosition.First
             Dim ne As NavigatingEventArgs = Nothing
 
             ' Rules are checked only while editing; a failing row stops navigation before
@@ -196,7 +196,7 @@ Namespace Business
 
                 If CheckRulesOnRow(False) = False Then
                     AllowNavigate = False
-                    SharedPosition = BusinessNavigatedPosition.NavigationError
+                    NewPosition = BusinessNavigatedPosition.NavigationError
                 End If
             End If
             If AllowNavigate = True Then
@@ -220,11 +220,11 @@ Namespace Business
 
                             'GetIndexOfPrimaryKey has its own internal validation to 
                             'make sure the correct number of primary key field values is passed.
-                            NewSharedIndexPosition = GetIndexOfPrimaryKey(PrimaryKeyValues)
+                            NewIndexPosition = GetIndexOfPrimaryKey(PrimaryKeyValues)
 
                             ' -1 means the key was not found; the current index is left unchanged.
-                            If NewSharedIndexPosition > -1 Then
-                                _CurrentRowIndex = NewSharedIndexPosition
+                            If NewIndexPosition > -1 Then
+                                _CurrentRowIndex = NewIndexPosition
                                 AllowNavigate = True
                             Else
                                 AllowNavigate = False
@@ -306,23 +306,23 @@ Namespace Business
 
                     'Determine new position
                     If _CurrentRowIndex = 0 Then
-                        SharedPosition = BusinessNavigatedPosition.First
+                        NewPosition = BusinessNavigatedPosition.First
                     ElseIf _CurrentRowIndex = -1 Then
-                        SharedPosition = BusinessNavigatedPosition.Empty
+                        NewPosition = BusinessNavigatedPosition.Empty
                     ElseIf _CurrentRowIndex = Me.Count - 1 Then
-                        SharedPosition = BusinessNavigatedPosition.Last
+                        NewPosition = BusinessNavigatedPosition.Last
                     Else
-                        SharedPosition = BusinessNavigatedPosition.Middle
+                        NewPosition = BusinessNavigatedPosition.Middle
                     End If
 
                 Else
 
                     If _CurrentRowIndex = -1 Then
                         'navigating in an empty data set.
-                        SharedPosition = BusinessNavigatedPosition.Empty
+                        NewPosition = BusinessNavigatedPosition.Empty
                     Else
                         'CurrentRowIndex did not change successfully
-                        SharedPosition = BusinessNavigatedPosition.NavigationError
+                        NewPosition = BusinessNavigatedPosition.NavigationError
                     End If
                 End If
 
@@ -339,7 +339,7 @@ Namespace Business
                 End If
 
                 'Raise the Navigated event for the parent data layer.
-                OnNavigated(New NavigatedEventArgs(SharedPosition, _CurrentRowIndex, IsRefill))
+                OnNavigated(New NavigatedEventArgs(NewPosition, _CurrentRowIndex, IsRefill))
             End If
 
             If ne Is Nothing OrElse ne.Cancel = True Then
@@ -845,14 +845,14 @@ Namespace Business
 
             ' A change is judged against _CurrentRowIndexInternal, while the position is worked
             ' out from _CurrentRowIndex.
-            Dim SharedCurIndex As Boolean = (_CurrentRowIndexInternal <> NewIndex)
-            Dim SharedPosition As BusinessNavigatedPosition
+            Dim IndexChanged As Boolean = (_CurrentRowIndexInternal <> NewIndex)
+            Dim NewPosition As BusinessNavigatedPosition
 
             _CurrentRowIndexInternal = NewIndex
 
             ' Navigated is raised even when the index is unchanged, reporting Empty or
             ' NavigationError.
-            If SharedCurIndex Then
+            If IndexChanged Then
 
                 'Clear the Error Provider.
                 If _ErrorProvider IsNot Nothing Then
@@ -861,26 +861,26 @@ Namespace Business
 
                 'Determine new position
                 If _CurrentRowIndex = 0 Then
-                    SharedPosition = BusinessNavigatedPosition.First
+                    NewPosition = BusinessNavigatedPosition.First
                 ElseIf _CurrentRowIndex = -1 Then
-                    SharedPosition = BusinessNavigatedPosition.Empty
+                    NewPosition = BusinessNavigatedPosition.Empty
                 ElseIf _CurrentRowIndex = Me.Count - 1 Then
-                    SharedPosition = BusinessNavigatedPosition.Last
+                    NewPosition = BusinessNavigatedPosition.Last
                 Else
-                    SharedPosition = BusinessNavigatedPosition.Middle
+                    NewPosition = BusinessNavigatedPosition.Middle
                 End If
             Else
                 If _CurrentRowIndex = -1 Then
                     'navigating in an empty data set.
-                    SharedPosition = BusinessNavigatedPosition.Empty
+                    NewPosition = BusinessNavigatedPosition.Empty
                 Else
                     'CurrentRowIndex did not change successfully
-                    SharedPosition = BusinessNavigatedPosition.NavigationError
+                    NewPosition = BusinessNavigatedPosition.NavigationError
                 End If
             End If
 
             'Raise the navigated event.
-            OnNavigated(New NavigatedEventArgs(SharedPosition, NewIndex, False))
+            OnNavigated(New NavigatedEventArgs(NewPosition, NewIndex, False))
 
         End Sub
 
@@ -931,7 +931,7 @@ Namespace Business
         Private Function ShowBrokenRules(ByVal RaiseCheckedEvent As Boolean) As Boolean
 
             Dim bndg As UI.Windows.Forms.IBusinessBindable
-            Dim SharedArgs As BusinessRulesCheckedEventArgs = Nothing
+            Dim CheckedArgs As BusinessRulesCheckedEventArgs = Nothing
 
             ' The provider is created on first use and cleared on later calls, so only current
             ' errors remain.
@@ -962,14 +962,14 @@ Namespace Business
                 Dim oNewCollection As New Dictionary(Of BusinessLayer, BrokenRulesCollection)
                 oNewCollection.Add(Me, _BrokenRules)
                 ' Passes the broken-rule count for the current row and the count across all rows.
-                SharedArgs = New BusinessRulesCheckedEventArgs(_BrokenRules.CountByRowIndex(_CurrentRowIndex), _BrokenRules.Count, oNewCollection, Me)
-                OnBusinessRulesChecked(SharedArgs)
+                CheckedArgs = New BusinessRulesCheckedEventArgs(_BrokenRules.CountByRowIndex(_CurrentRowIndex), _BrokenRules.Count, oNewCollection, Me)
+                OnBusinessRulesChecked(CheckedArgs)
             End If
 
-            If SharedArgs IsNot Nothing Then
+            If CheckedArgs IsNot Nothing Then
                 ' Only a handler setting IgnoreRulesAndForceSave makes this True; without the
                 ' event the result is always False.
-                Return SharedArgs.IgnoreRulesAndForceSave
+                Return CheckedArgs.IgnoreRulesAndForceSave
             Else
                 Return False
             End If
