@@ -87,11 +87,10 @@ Partial Public Class BusinessLayer
             oSQLStatement.Append(" AND ")
 
             'Generate the key value
-            Dim oSQLStatementFieldValue As Object = pk(primaryKeyIndex)
             ' Each key value is paired with PrimaryKeyFields by index, so pk must list its values
             ' in the same order. The SqlDbType comes from the column's native type, not from the
             ' .NET type of the value.
-            oCommand.Parameters.AddWithValue(String.Concat("@", PrimaryKeyFields(primaryKeyIndex)), oSQLStatementFieldValue).SqlDbType = FieldNativeDbTypes(PrimaryKeyFields(primaryKeyIndex))
+            oCommand.Parameters.AddWithValue(String.Concat("@", PrimaryKeyFields(primaryKeyIndex)), pk(primaryKeyIndex)).SqlDbType = FieldNativeDbTypes(PrimaryKeyFields(primaryKeyIndex))
         Next
 
         'Chop off and
@@ -122,11 +121,10 @@ Partial Public Class BusinessLayer
             oSql.Append(" AND ")
 
             'Generate the key value
-            Dim oSQLStatementFieldValue As Object = pk(primaryKeyIndex)
             ' Each key value is paired with PrimaryKeyFields by index, so pk must list its values
             ' in the same order. The SqlDbType comes from the column's native type, not from the
             ' .NET type of the value.
-            oCommand.Parameters.AddWithValue(String.Concat("@", PrimaryKeyFields(primaryKeyIndex)), oSQLStatementFieldValue).SqlDbType = FieldNativeDbTypes(PrimaryKeyFields(primaryKeyIndex))
+            oCommand.Parameters.AddWithValue(String.Concat("@", PrimaryKeyFields(primaryKeyIndex)), pk(primaryKeyIndex)).SqlDbType = FieldNativeDbTypes(PrimaryKeyFields(primaryKeyIndex))
         Next
 
         'Chop off and
