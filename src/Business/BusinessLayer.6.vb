@@ -476,7 +476,7 @@ Partial Public Class BusinessLayer
 #End Region
 
 #Region "IEditableObject"
-    Private Sub VelmeNex_StrataFrame_Business_IEditableObject_BeginEdit() Implements IEditableObject.BeginEdit
+    Private Sub IEditableObject_BeginEdit() Implements IEditableObject.BeginEdit
         ' Outside the view range this does nothing, so BeginEdit is safe with no current row.
         If (CurrentRowIndex > -1) AndAlso (CurrentRowIndex < CurrentView.Count) Then
             CurrentView(CurrentRowIndex).BeginEdit()
