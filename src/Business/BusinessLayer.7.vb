@@ -172,7 +172,7 @@ Namespace Business
             'If the specified PreSave PK exists in the internal PK pre/post saved 
             'values collection, then get the related PostSave PK and return it.
             If (_PrimaryKeyPostPreSaveValues.ContainsPrePkValue(PreSavePrimaryKeyValue)) Then
-                PostSaveValue = DirectCast(_PrimaryKeyPostPreSaveValues.GetPostValue(PreSavePrimaryKeyValue), Object)
+                PostSaveValue = _PrimaryKeyPostPreSaveValues.GetPostValue(PreSavePrimaryKeyValue)
             End If
 
             Return PostSaveValue
