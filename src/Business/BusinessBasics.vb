@@ -21,9 +21,9 @@ Public NotInheritable Class BusinessBasics
 
 		Dim temp As Control = ctrl
 		While temp IsNot Nothing
-			Dim temp2 As IErrorProviderHost = TryCast(temp, IErrorProviderHost)
-			If temp2 IsNot Nothing Then
-				Return temp2
+			Dim host As IErrorProviderHost = TryCast(temp, IErrorProviderHost)
+			If host IsNot Nothing Then
+				Return host
 			End If
 			temp = temp.Parent
 		End While
