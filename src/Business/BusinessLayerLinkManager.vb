@@ -1818,7 +1818,7 @@ Namespace Business
             Dim CurrentTable2RowIndex As Integer
             Dim Counter As Integer
             Dim Counter2 As Integer
-            Dim CheckWithOneTable As Boolean
+            Dim CheckWithTable1 As Boolean
             Dim CheckWithTable2 As Boolean
             Dim CheckWithTwoTables As Boolean
             Dim WhereClause As WhereStatement
@@ -1827,11 +1827,11 @@ Namespace Business
 
             ValidateProperties(True, True, True, "Automatic TableLink Fill")
 
-            ' CheckWithOneTable is True when Table1 takes part in the search.
-            CheckWithOneTable = CheckTable1 AndAlso _Table1.Count > 0
+            ' CheckWithTable1 is True when Table1 takes part in the search.
+            CheckWithTable1 = CheckTable1 AndAlso _Table1.Count > 0
             CheckWithTable2 = CheckTable2 AndAlso _Table2.Count > 0
 
-            CheckWithTwoTables = CheckWithOneTable AndAlso CheckWithTable2
+            CheckWithTwoTables = CheckWithTable1 AndAlso CheckWithTable2
 
             Query = New QueryInformation
             Query.QueryType = QueryTypeOptions.Select
@@ -1850,7 +1850,7 @@ Namespace Business
             If CheckWithTwoTables = True Then
                 ColumnList.AddRange(_ForeignKeyToTable1)
                 ColumnList.AddRange(_ForeignKeyToTable2)
-            ElseIf CheckWithOneTable = True Then
+            ElseIf CheckWithTable1 = True Then
                 ColumnList.AddRange(_ForeignKeyToTable1)
             ElseIf CheckWithTable2 = True Then
                 ColumnList.AddRange(_ForeignKeyToTable2)
@@ -1888,7 +1888,7 @@ Namespace Business
                     ClearTableLink = True
                 End If
 
-            ElseIf CheckWithOneTable = True Then
+            ElseIf CheckWithTable1 = True Then
                 If _Table1.MoveFirst() = True Then
                     Do
                         For Each Column In _PrimaryKeyOnTable1
