@@ -482,7 +482,7 @@ Public Class DataLayer : Implements IDisposable
         'Initial create the QueryInfo object, and variables for use in this method.
         Dim QueryInfo As New QueryInformation()
         Dim PrimaryKeys As New List(Of String)
-        Dim InsertColumn As DataColumn
+        Dim UpdateColumn As DataColumn
 
         'Load the database information for the query type.
         QueryInfo.QueryType = QueryTypeOptions.Update
@@ -505,8 +505,8 @@ Public Class DataLayer : Implements IDisposable
         QueryInfo.ShouldNativeDbTypesBeConverted = _BusinessObject.ShouldNativeDbTypesBeConverted
 
         'Loop through the columns in the table performing certain actions.
-        For Each InsertColumn In UpdatingTable.Columns
-            _FindName = InsertColumn.ColumnName
+        For Each UpdateColumn In UpdatingTable.Columns
+            _FindName = UpdateColumn.ColumnName
 
             Dim FoundName As String = _BusinessObject.AllFieldsList.Find(AddressOf EqualsNameCaseInsensitive)
 
