@@ -278,10 +278,7 @@ Public Class DataLayer : Implements IDisposable
             Throw New DataLayerException("The DataSourceKey [" & NewDataSourceKey & "] was not found within the available DataSources.")
         End If
 
-        Dim NewDataSource As DbDataSourceItem
-        NewDataSource = DataSources(NewDataSourceKey)
-
-        _InternalDataSource = NewDataSource
+        _InternalDataSource = DataSources(NewDataSourceKey)
     End Sub
 
     ''' <summary>
