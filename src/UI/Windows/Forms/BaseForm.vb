@@ -1603,7 +1603,7 @@ Partial Public Class BaseForm
     ''' </summary>
     Protected Overrides Sub OnLoad(ByVal e As System.EventArgs)
         If Not DesignMode Then
-            Localization.SetLocalizationOnControl(CType(Me, ILocalizable))
+            Localization.SetLocalizationOnControl(Me)
             InitializeFormLoadObjects()
         End If
         MyBase.OnLoad(e)
