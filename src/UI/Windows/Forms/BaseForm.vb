@@ -1563,7 +1563,7 @@ Partial Public Class BaseForm
             MyBase.OnFormClosing(e)
             If Not e.Cancel Then
                 unsaved_changes_flag = False
-                Dim say_args As New Business.UnsavedChangesExistEventArgs
+                Dim UnsavedChangesArgs As New Business.UnsavedChangesExistEventArgs
                 ' Dirtiness is checked across every business object on the form, whatever
                 ' IncludeInFormSaveType says. The save below only covers GetListOfSaveBOs, so a
                 ' dirty object outside that list stays unsaved.
@@ -1574,11 +1574,11 @@ Partial Public Class BaseForm
                     End If
                 Next
                 If unsaved_changes_flag Then
-                    RaiseUnsavedChangesExistEvent(say_args)
+                    RaiseUnsavedChangesExistEvent(UnsavedChangesArgs)
                     ' Cancel keeps the form open. Save keeps it open unless the whole save returns
                     ' Saved; the parameterless Save is non-transactional. Any other status, such
                     ' as Quit, lets the form close without undoing the changes.
-                    Select Case say_args.ExitStatus
+                    Select Case UnsavedChangesArgs.ExitStatus
                         Case Business.ExitStatus.Cancel
                             e.Cancel = True
                         Case Business.ExitStatus.Save
