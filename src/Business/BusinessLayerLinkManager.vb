@@ -610,7 +610,6 @@ Namespace Business
         ''' Moves TableLink to the first link row that points at Table1's current record.
         ''' </summary>
         Protected Overridable Sub HandleTable1CurrentRowIndexMoved(ByVal sender As Object, ByVal e As EventArgs)
-            Dim PKValues As New List(Of Object)
             Dim RowFilter As New StringBuilder(1024)
             Dim CurrentRow As DataRow
             Dim Counter As Integer
@@ -692,7 +691,6 @@ Namespace Business
         ''' Navigate instead of MoveAbsolute.
         ''' </summary>
         Protected Overridable Sub HandleTable1Navigated(ByVal e As NavigatedEventArgs)
-            Dim PKValues As New List(Of Object)
             Dim RowFilter As New StringBuilder(1024)
             Dim CurrentRow As DataRow
             Dim Counter As Integer
@@ -789,7 +787,6 @@ Namespace Business
         ''' PrimaryKeyOnTable2.
         ''' </summary>
         Protected Overridable Sub HandleTable2CurrentRowIndexMoved(ByVal sender As Object, ByVal e As EventArgs)
-            Dim PKValues As New List(Of Object)
             Dim RowFilter As New StringBuilder(1024)
             Dim CurrentRow As DataRow
             Dim Counter As Integer
@@ -851,7 +848,6 @@ Namespace Business
         ''' Mirror of HandleTable1Navigated for Table2.
         ''' </summary>
         Protected Overridable Sub HandleTable2Navigated(ByVal e As NavigatedEventArgs)
-            Dim PKValues As New List(Of Object)
             Dim RowFilter As New StringBuilder(1024)
             Dim CurrentRow As DataRow
             Dim Counter As Integer
@@ -932,7 +928,6 @@ Namespace Business
         ''' filter.
         ''' </summary>
         Protected Overridable Sub HandleTableLinkCurrentRowIndexMoved(ByVal sender As Object, ByVal e As EventArgs)
-            Dim PKValues As New List(Of Object)
             Dim RowFilter As New StringBuilder(1024)
             Dim CurrentRow As DataRow
             Dim Counter As Integer
@@ -1041,7 +1036,6 @@ Namespace Business
         ''' MoveAbsolute on Table1 and Table2.
         ''' </summary>
         Protected Overridable Sub HandleTableLinkNavigated(ByVal e As NavigatedEventArgs)
-            Dim PKValues As New List(Of Object)
             Dim RowFilter As New StringBuilder(1024)
             Dim CurrentRow As DataRow
             Dim Counter As Integer
@@ -1688,7 +1682,6 @@ Namespace Business
             Dim GatheredPKValues As New List(Of PrimaryKeyValue)
             Dim CurrentPK As PrimaryKeyValue
             Dim PKValue As PrimaryKeyValue
-            Dim Counter As Integer
             Dim Counter2 As Integer
 
             ValidateProperties(True, False, True, "Table1 Fill")
@@ -1756,7 +1749,6 @@ Namespace Business
             Dim GatheredPKValues As New List(Of PrimaryKeyValue)
             Dim CurrentPK As PrimaryKeyValue
             Dim PKValue As PrimaryKeyValue
-            Dim Counter As Integer
             Dim Counter2 As Integer
 
             ValidateProperties(False, True, True, "Table2 Fill")
@@ -1816,8 +1808,6 @@ Namespace Business
             Dim Query As QueryInformation
             Dim CurrentTable1RowIndex As Integer
             Dim CurrentTable2RowIndex As Integer
-            Dim Counter As Integer
-            Dim Counter2 As Integer
             Dim CheckWithTable1 As Boolean
             Dim CheckWithTable2 As Boolean
             Dim CheckWithTwoTables As Boolean
