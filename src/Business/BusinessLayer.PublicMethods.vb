@@ -45,7 +45,7 @@ Namespace Business
 
         Public Shared Sub TransactionRollback(ByVal DataSourceKey As String)
             ' When no key is given, "DEF_TRANS_KEY" is used as the transaction key.
-            TransactionRollback(DataSourceKey, "DEF_TRANS_KEY")
+            TransactionRollback(DataSourceKey, DEFAULT_TRANSACTIONKEY)
         End Sub
 
         ''' <summary>
@@ -67,7 +67,7 @@ Namespace Business
         ''' Begins a transaction on the data source under the transaction key "DEF_TRANS_KEY".
         ''' </summary>
         Public Shared Sub TransactionBegin(ByVal DataSourceKey As String, ByVal IsoLevel As IsolationLevel)
-            TransactionBegin(DataSourceKey, "DEF_TRANS_KEY", IsoLevel)
+            TransactionBegin(DataSourceKey, DEFAULT_TRANSACTIONKEY, IsoLevel)
         End Sub
 
         ''' <summary>
@@ -86,7 +86,7 @@ Namespace Business
         ''' Commits the transaction with the key "DEF_TRANS_KEY".
         ''' </summary>
         Public Shared Sub TransactionCommit(ByVal DataSourceKey As String)
-            TransactionCommit(DataSourceKey, "DEF_TRANS_KEY")
+            TransactionCommit(DataSourceKey, DEFAULT_TRANSACTIONKEY)
         End Sub
 
         ''' <summary>
@@ -493,7 +493,7 @@ Namespace Business
         ''' Saves the changed rows, in the transaction "DEF_TRANS_KEY" when Transactional is set.
         ''' </summary>
         Public Function Save(ByVal Transactional As Boolean) As SaveUndoResult
-            Return Save(Transactional, "DEF_TRANS_KEY")
+            Return Save(Transactional, DEFAULT_TRANSACTIONKEY)
         End Function
 
         ''' <summary>

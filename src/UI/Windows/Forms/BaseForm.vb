@@ -1880,7 +1880,7 @@ Partial Public Class BaseForm
 
     Public Overridable Function Save(ByVal Transactional As Boolean) As Data.SaveUndoResult
         ' Supplies a fixed transaction key, so every call through this overload uses the same key.
-        Return Save(Transactional, "DEF_TRANS_KEY")
+        Return Save(Transactional, DEFAULT_TRANSACTIONKEY)
     End Function
 
     ''' <summary>
